@@ -352,7 +352,7 @@ Public Class MainWindow
 
     Public Sub New()
 
-        If Globalization.CultureInfo.CurrentCulture.Name <> "ko-KR" Then
+        If Global.System.Globalization.CultureInfo.CurrentCulture.Name <> "ko-KR" Then
             res.Culture = New CultureInfo("en-US")
         End If
 
@@ -733,7 +733,7 @@ Public Class MainWindow
             AddHandler popUserAccount.Click, AddressOf contextMenu_switchUsers
             .Items.Add("-")
 
-            If Globalization.CultureInfo.CurrentCulture.Name = "ko-KR" Then
+            If Global.System.Globalization.CultureInfo.CurrentCulture.Name = "ko-KR" Then
                 AddHandler .Items.Add(res.m6).Click, AddressOf contextMenu_About
             End If
             AddHandler .Items.Add(res.m7).Click, AddressOf contextMenu_Close

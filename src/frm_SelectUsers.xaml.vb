@@ -25,7 +25,7 @@ Public Class frm_SelectUsers
             Dim Accounts() As String = regKey.GetValueNames
             For Each Account As String In Accounts
                 ' Value names beginning with * are not listed as accounts.
-                If Not Left(Account, 1) = "*" Then
+                If Not Strings.Left(Account, 1) = "*" Then
                     AddUserIcon(Account)
                 End If
             Next
@@ -50,7 +50,7 @@ Public Class frm_SelectUsers
     Private Sub AddUserIcon(ByVal NameBase64 As String)
         Try
             Dim Nm As String = Base64Decode(NameBase64)
-            Dim Ch As String = Left(Nm, 1)
+            Dim Ch As String = Strings.Left(Nm, 1)
             Dim mBackground As New Windows.Media.SolidColorBrush( _
               StringToMediaColor( _
               CStr(ReadRegKey("CU", "Software\ICanZoomit\" & NameBase64, "InitialColor", False))))

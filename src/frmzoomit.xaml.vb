@@ -489,7 +489,7 @@ Partial Public Class frmZoom
             ' IsProcessing. Exceptions are swallowed so Close always runs.
             Do While (IsProcessing)
                 MyDoEvents()
-                Threading.Thread.Sleep(100)
+                System.Threading.Thread.Sleep(100)
             Loop
         Catch ex As Exception
 
@@ -539,7 +539,7 @@ Partial Public Class frmZoom
 
                                                       End If
                                                   End If
-                                                  Threading.Thread.Sleep(10)
+                                                  System.Threading.Thread.Sleep(10)
 
 
                                               Loop

@@ -62,8 +62,7 @@ Namespace My
         ''' This class is used to access the Windows in this project. 
         ''' This class is not directly creatable but it is created by MyWpfExtension
         ''' </summary>
-        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never), _
-         Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Friend NotInheritable Class MyWindows
 
 #Region "Child Window factory"
@@ -80,8 +79,8 @@ Namespace My
             ''' <summary>
             ''' Returns Instance when it is set, else builds a new T. Each type under construction
             ''' on this thread is recorded, so a constructor that reads its own My.Windows property
-            ''' throws instead of recursing without end. The MyGroupCollection attribute on this
-            ''' class names this method and Dispose__Instance__, so both names must stay.
+            ''' throws instead of recursing without end. The window properties below call this
+            ''' method and Dispose__Instance__.
             ''' </summary>
             <Global.System.Diagnostics.DebuggerHidden()> _
             Private Shared Function Create__Instance__(Of T As {New, Global.System.Windows.Window})(ByVal Instance As T) As T
