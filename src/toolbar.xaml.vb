@@ -577,7 +577,7 @@ Public Class toolBar
     Dim ScreenIndex As Integer = 0
     ' The tooltip is cleared and pending UI work is processed before drawing starts, then restored
     ' afterwards.
-    Dim tmpToolTip As String = start.ToolTip.ToString()
+    Dim tmpToolTip As Object = start.ToolTip
     start.ToolTip = Nothing
     MyDoEvents()
     ' The chosen monitor is honoured only in hover mode with several screens and an index above 0.
