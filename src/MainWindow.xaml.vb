@@ -207,6 +207,7 @@ Public Class MainWindow
                 _ZoomForm.IsPause = True
                 _ZoomForm.IsMagWindowShowCursor = False
                 _ZoomForm.IsMouserPosLock = True
+                SelectedScreenIndex = _ZoomForm.screenIndex
                 _DrawForm = New frmCanvas(_ZoomForm.screenIndex, True, True, _ZoomForm.GetCaptureRect, _ZoomForm.Magnification)
                 _ZoomForm.Visibility = Windows.Visibility.Hidden
 
@@ -652,9 +653,9 @@ Public Class MainWindow
                 Return True
 
             ElseIf FncKeyTable("InvertColor") = shotKeyValue Then
+                IsFunctionFormStarting = False
                 If Not _ZoomForm Is Nothing Then
                     _ZoomForm.InvertColor = Not _ZoomForm.InvertColor
-                    IsFunctionFormStarting = False
 
                     Return True
                 End If
@@ -1148,6 +1149,13 @@ Public Class MainWindow
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Index of the primary screen in Screen.AllScreens, -1 when none is primary.
+    ''' </summary>
+    Private Function getMainScreenIndex() As Integer
+        Return Array.FindIndex(Screen.AllScreens, Function(scr) scr.Primary)
+    End Function
 
     Private Sub GetScreenDpi()
         Dim dpiR = PresentationSource.FromVisual(System.Windows.Application.Current.MainWindow).CompositionTarget.TransformToDevice.M11

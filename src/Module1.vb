@@ -460,7 +460,7 @@ Module Module1
         Else
             fstyle = System.Drawing.FontStyle.Regular
         End If
-        Dim fFont As New System.Drawing.Font(fontInfo.FontFamily.ToString, fontInfo.FontSize, fstyle)
+        Dim fFont As New System.Drawing.Font(fontInfo.FontFamily.ToString, CSng(fontInfo.FontSize), fstyle)
         obj_Font.FontInfo = fFont
         Return fontInfo.Foreground.Color
     End Function
@@ -563,9 +563,9 @@ Module Module1
                 Case "OEMOPENBRACKETS" : rtnChar = "["
                 Case "OEM6" : rtnChar = "]"
                 Case "OEMQUOTES", "OEM7" : rtnChar = "'"
-                Case "Oem1" : rtnChar = ";"
-                Case "OemComma" : rtnChar = ","
-                Case "OemPeriod" : rtnChar = "."
+                Case "OEM1" : rtnChar = ";"
+                Case "OEMCOMMA" : rtnChar = ","
+                Case "OEMPERIOD" : rtnChar = "."
                 Case "OEMQUESTION" : rtnChar = "/"
                 Case "OEM5" : rtnChar = "\"
                 Case "DIVIDE" : rtnChar = "/"
