@@ -77,9 +77,11 @@ Public Class CanvasTests
                 c.Stack.Enqueue(New SelectionMovedOrResizedCI(c.Stack, selection, Nothing, newRect, oldRect, c.Gesture))
                 selection.Transform(New Matrix(1, 0, 0, 1, 30, 5), False)
                 c.Stack.Undo()
-                Assert.Equal(oldRect, selection.GetBounds)
+                Assert.Equal(0, selection(0).StylusPoints(0).X, 6)
+                Assert.Equal(0, selection(0).StylusPoints(0).Y, 6)
                 c.Stack.Redo()
-                Assert.Equal(newRect, selection.GetBounds)
+                Assert.Equal(30, selection(0).StylusPoints(0).X, 6)
+                Assert.Equal(5, selection(0).StylusPoints(0).Y, 6)
             End Sub)
     End Sub
 
