@@ -14,7 +14,7 @@ Public Class CommandStack
         StrokeCollection = strokes
     End Sub
 
-    ' A change of the same gesture joins the last step; any new change empties redo.
+    ' A change that TryMerge joins to the last step adds no step; any new change empties redo.
     Public Sub Enqueue(item As CommandItem)
         If _isUpdating Then Exit Sub
         If _undoStack.Count = 0 OrElse Not _undoStack.Peek.TryMerge(item) Then _undoStack.Push(item)
@@ -84,7 +84,9 @@ Public Class StrokesAddedOrRemovedCI
 
     Public Overrides Function TryMerge(newItem As CommandItem) As Boolean
         Dim item As StrokesAddedOrRemovedCI = TryCast(newItem, StrokesAddedOrRemovedCI)
+        ' Only one eraser gesture removes several strokes that undo as one step.
         If item Is Nothing OrElse item._editingMode <> _editingMode OrElse item._editingOperationCount <> _editingOperationCount Then Return False
+        If _editingMode <> InkCanvasEditingMode.EraseByStroke AndAlso _editingMode <> InkCanvasEditingMode.EraseByPoint Then Return False
         ' A stroke added earlier in the same gesture and removed now drops out of both.
         For Each s As Stroke In item._removed
             If _added.Contains(s) Then _added.Remove(s) Else _removed.Add(s)

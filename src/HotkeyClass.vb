@@ -39,8 +39,8 @@ Public Class HotkeyClass
     End Function
 
     ''' <summary>
-    ''' Looks the keys held now up in the user's table and returns the function's built-in
-    ''' combination. Alt is ignored. False when nothing bound is held.
+    ''' Looks the keys held now up in the fixed table, then the user's, and returns the function's
+    ''' built-in combination. Alt is ignored. False when nothing bound is held.
     ''' </summary>
     Public Function GetPressKeysToShotkeys(ByRef isCtrl As Boolean, ByRef isShift As Boolean, ByRef charKey As String) As Boolean
         Dim s As String = ""
@@ -55,7 +55,7 @@ Public Class HotkeyClass
         Next
 
         s = HotkeyTable.HotkeyEncode((Keyboard.Modifiers And ModifierKeys.Control) <> 0, (Keyboard.Modifiers And ModifierKeys.Shift) <> 0, False, s)
-        Dim id As String = If(_HashArry(s), _DisAbleArry(s))
+        Dim id As String = If(_DisAbleArry(s), _HashArry(s))
         If id Is Nothing Then Return False
         Return getHotkey(id, isCtrl, isShift, False, charKey, "")
     End Function

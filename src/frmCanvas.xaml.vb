@@ -354,6 +354,8 @@ Public Class frmCanvas
         Me.Cursor = Nothing
 
         Try
+            ' With the board open inkCanvas1 holds the board's ink: the screen ink is swapped back.
+            If blackBoard.IsShow(True) Then blackBoard.IsShow(True) = False
             ' Strokes are kept for GetRecentWrite only when there are any, so closing an empty
             ' canvas keeps the earlier saved session.
             If inkCanvas1.Strokes.Count > 0 Then

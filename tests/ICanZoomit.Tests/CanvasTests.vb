@@ -43,6 +43,13 @@ Public Class CanvasTests
                 c.Draw(60)
                 c.Stack.Redo()
                 Assert.Equal(3, c.Ink.Strokes.Count)
+                ' A clear from the keyboard (E) and the next stroke share the gesture number: two steps.
+                c.Ink.Strokes.Clear()
+                c.Ink.Strokes.Add(New Stroke(Points(80, 0, 90, 10)))
+                c.Stack.Undo()
+                Assert.Equal(0, c.Ink.Strokes.Count)
+                c.Stack.Undo()
+                Assert.Equal(3, c.Ink.Strokes.Count)
             End Sub)
     End Sub
 
