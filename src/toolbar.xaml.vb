@@ -105,8 +105,8 @@ Public Class toolBar
     Dim ButtonHeight As Double = topIcon.ActualHeight
 
     pause.Visibility = Windows.Visibility.Visible
-    start.Visibility = Windows.Visibility.Hidden
-    monitor.Visibility = Windows.Visibility.Hidden
+    start.Visibility = Windows.Visibility.Collapsed
+    monitor.Visibility = Windows.Visibility.Collapsed
     timer.Visibility = Windows.Visibility.Hidden
     setup.Visibility = Windows.Visibility.Hidden
 
@@ -117,7 +117,7 @@ Public Class toolBar
     For i As Integer = 0 To grdButtonArea.Children.Count - 1
       Button = CType(grdButtonArea.Children.Item(i), toolbarGroupButton)
 
-      If Button.Visibility = Windows.Visibility.Collapsed Then
+      If Button.Visibility = Windows.Visibility.Hidden Then
         Button.Visibility = Windows.Visibility.Visible
       End If
 
@@ -144,8 +144,8 @@ Public Class toolBar
     timer.Visibility = Windows.Visibility.Visible
     setup.Visibility = Windows.Visibility.Visible
 
-    copyclipboard.Visibility = Windows.Visibility.Hidden
-    save.Visibility = Windows.Visibility.Hidden
+    copyclipboard.Visibility = Windows.Visibility.Collapsed
+    save.Visibility = Windows.Visibility.Collapsed
     imgCheck.Visibility = Windows.Visibility.Hidden
 
     Dim Button As toolbarGroupButton
