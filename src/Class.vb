@@ -230,8 +230,12 @@ Public Class Stroke_Line
         Set(ByVal value As System.Windows.Media.Color)
             penLine = New System.Windows.Media.Pen(New System.Windows.Media.SolidColorBrush(value), Me.DrawingAttributes.Height)
             penArrow = New System.Windows.Media.Pen(New System.Windows.Media.SolidColorBrush(value), Me.DrawingAttributes.Height)
+            ' The new line pen gets the constructor's round caps and the dotted style of the
+            ' property data back.
+            penLine.StartLineCap = PenLineCap.Round
+            penLine.EndLineCap = PenLineCap.Round
             If IsDashStyle Then
-                penLine.DashStyle = New DashStyle(New Double() {2, 2}, 0)
+                penLine.DashStyle = System.Windows.Media.DashStyles.Dot
             End If
             DrawingAttributes.Color = value
         End Set

@@ -111,7 +111,7 @@ Public Class Ctl_HotKey
     ' F10 arrives as a system key, so it is checked through SystemKey and rejected.
     If e.SystemKey = System.Windows.Input.Key.F10 Then
       MtrMsg(Localization.res.m147)
-    ElseIf HotKey.UseableShotKeys.Contains(e.Key) = False Then
+    ElseIf HotKey.UseableShotKeys.Contains(If(e.Key = Key.ImeProcessed, e.ImeProcessedKey, e.Key)) = False Then
       MtrMsg(Localization.res.m148)
     Else
       txtKey.Text = HotKey.OEMKEY_TO_String(keyString)

@@ -466,7 +466,7 @@ Public Class MainWindow
                     Exit For
                 End If
             Next
-
+            regKey.Close()
         End If
 
         If retv_IsSelect Then
@@ -935,7 +935,7 @@ Public Class MainWindow
                 End If
 
                 ' 업데이트 필요시 다이어로그 박스 출력 모드로 변환
-                If CDbl(retvs(0)) > CDbl(prgVer) Then
+                If Val(retvs(0)) > Val(prgVer) Then
 
                     If MsgBox(res.m8, vbYesNo) = MsgBoxResult.No Then
                         Return False

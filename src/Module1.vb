@@ -94,8 +94,9 @@ Module Module1
         bi3.CacheOption = BitmapCacheOption.OnLoad
         bi3.StreamSource = New MemoryStream()
         ' WriteTo copies the whole buffer whatever fMem's Position is, so the caller need not
-        ' rewind it.
+        ' rewind it. The copy is rewound, since the decoder reads from its current position.
         fMem.WriteTo(bi3.StreamSource)
+        bi3.StreamSource.Position = 0
         bi3.EndInit()
         Return bi3
     End Function
@@ -126,7 +127,11 @@ Module Module1
             ' DrawingImage.
             encoder.Frames.Add(BitmapFrame.Create(CType(fBitmapImage, System.Windows.Media.Imaging.BitmapSource)))
             encoder.Save(outStream)
-            Return New System.Drawing.Bitmap(outStream)
+            ' A bitmap read from a stream needs that stream for its whole life, so a copy is
+            ' returned that does not.
+            Using decoded As New System.Drawing.Bitmap(outStream)
+                Return New System.Drawing.Bitmap(decoded)
+            End Using
         End Using
     End Function
 
@@ -289,12 +294,13 @@ Module Module1
 
     Public Function DownLoad_File(sourceURL As String, savePath As String) As Boolean
         Try
-            Dim myWebClient As New WebClient
-            ' An existing file is deleted before downloading, so a failed download leaves no file
-            ' at that path and returns False.
-            If Dir(savePath, FileAttribute.Archive) <> "" Then Kill(savePath)
-            myWebClient.DownloadFile(sourceURL, savePath)
-            Return True
+            Using myWebClient As New WebClient
+                ' An existing file is deleted before downloading, so a failed download leaves no
+                ' file at that path and returns False.
+                If Dir(savePath, FileAttribute.Archive) <> "" Then Kill(savePath)
+                myWebClient.DownloadFile(sourceURL, savePath)
+                Return True
+            End Using
         Catch ex As Exception
             Return False
         End Try
@@ -647,14 +653,17 @@ Module Module1
             ' cannot be opened for writing, CreateSubKey throws and the read also gives "".
             Select Case HKEY
                 Case "LM"
-                    RtnVal = Registry.LocalMachine.CreateSubKey(KeyString).GetValue(KeyName)
-                    Registry.LocalMachine.Close()
+                    Using subKey As RegistryKey = Registry.LocalMachine.CreateSubKey(KeyString)
+                        RtnVal = subKey.GetValue(KeyName)
+                    End Using
                 Case "CU"
-                    RtnVal = Registry.CurrentUser.CreateSubKey(KeyString).GetValue(KeyName)
-                    Registry.CurrentUser.Close()
+                    Using subKey As RegistryKey = Registry.CurrentUser.CreateSubKey(KeyString)
+                        RtnVal = subKey.GetValue(KeyName)
+                    End Using
                 Case "CR"
-                    RtnVal = Registry.ClassesRoot.CreateSubKey(KeyString).GetValue(KeyName)
-                    Registry.ClassesRoot.Close()
+                    Using subKey As RegistryKey = Registry.ClassesRoot.CreateSubKey(KeyString)
+                        RtnVal = subKey.GetValue(KeyName)
+                    End Using
                 Case Else
                     RtnVal = ""
             End Select
@@ -670,14 +679,17 @@ Module Module1
             If IsUserAccount Then KeyString = Replace(KeyString, "Software\ICanZoomit", "Software\ICanZoomit\" & MyAccountID)
             Select Case HKEY
                 Case "LM"
-                    Registry.LocalMachine.CreateSubKey(KeyString).SetValue(KeyName, KeyValue)
-                    Registry.LocalMachine.Close()
+                    Using subKey As RegistryKey = Registry.LocalMachine.CreateSubKey(KeyString)
+                        subKey.SetValue(KeyName, KeyValue)
+                    End Using
                 Case "CU"
-                    Registry.CurrentUser.CreateSubKey(KeyString).SetValue(KeyName, KeyValue)
-                    Registry.CurrentUser.Close()
+                    Using subKey As RegistryKey = Registry.CurrentUser.CreateSubKey(KeyString)
+                        subKey.SetValue(KeyName, KeyValue)
+                    End Using
                 Case "CR"
-                    Registry.ClassesRoot.CreateSubKey(KeyString).SetValue(KeyName, KeyValue)
-                    Registry.ClassesRoot.Close()
+                    Using subKey As RegistryKey = Registry.ClassesRoot.CreateSubKey(KeyString)
+                        subKey.SetValue(KeyName, KeyValue)
+                    End Using
             End Select
             Return True
         Catch ex As Exception
@@ -694,13 +706,13 @@ Module Module1
                 Case "LM"
                     ' OpenSubKey returns Nothing when the key does not exist, so DeleteValue then
                     ' throws and the result is False; a missing value also throws.
-                    Dim rst = Registry.LocalMachine.OpenSubKey(KeyString, True)
-                    rst.DeleteValue(KeyName)
-                    Registry.LocalMachine.Close()
+                    Using rst = Registry.LocalMachine.OpenSubKey(KeyString, True)
+                        rst.DeleteValue(KeyName)
+                    End Using
                 Case "CU"
-                    Dim rst = Registry.CurrentUser.OpenSubKey(KeyString, True)
-                    rst.DeleteValue(KeyName)
-                    Registry.CurrentUser.Close()
+                    Using rst = Registry.CurrentUser.OpenSubKey(KeyString, True)
+                        rst.DeleteValue(KeyName)
+                    End Using
             End Select
             Return True
         Catch ex As Exception

@@ -31,11 +31,11 @@ Public Class Registry_Import_Export
             Next
 
 
-            ' Reuses the split key of the last value moved, so the color lands under the same
-            ' account path.
-            WriteRegKey(xKeyInfo(0), xKeyInfo(1), "InitialColor", "#ff000000", False)
+            ' Written to the default account's own path, so it is set even when there was no
+            ' value to move, as on a first start.
+            WriteRegKey("CU", "Software\ICanZoomit\" & Base64Encode("default"), "InitialColor", "#ff000000", False)
         Catch ex As Exception
-
+            MtrMsg(ex.Message)
         End Try
 
     End Sub
@@ -46,9 +46,9 @@ Public Class Registry_Import_Export
     ''' </summary>
     Sub RegistryInfoExport(ByVal RegPath As String, ByVal saveFilePath As String)
 
-        Dim regsetting As Microsoft.Win32.RegistryKey
+        Dim regsetting As Microsoft.Win32.RegistryKey = Nothing
         Dim allData As New Hashtable
-        Dim Fs As IO.FileStream
+        Dim Fs As IO.FileStream = Nothing
         Dim binFormatter As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
 
         Try
@@ -60,21 +60,23 @@ Public Class Registry_Import_Export
             Next
             regsetting.Close()
         Catch ex As Exception
+            If regsetting IsNot Nothing Then regsetting.Close()
             MtrMsg(ex.Message)
             Exit Sub
         End Try
 
         ' The file is created, truncating any old one, only after the registry read succeeded. A
-        ' failed read leaves an existing file unchanged.
-        Fs = New IO.FileStream(saveFilePath, IO.FileMode.Create)
+        ' failed read leaves an existing file unchanged, and a file that can't be written is
+        ' reported like the other errors.
         binFormatter = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Try
+            Fs = New IO.FileStream(saveFilePath, IO.FileMode.Create)
             binFormatter.Serialize(Fs, allData)
         Catch ex As Exception
             MtrMsg(ex.Message)
             Exit Sub
         Finally
-            Fs.Close()
+            If Not Fs Is Nothing Then Fs.Close()
         End Try
     End Sub
 
@@ -117,6 +119,10 @@ Public Class Registry_Import_Export
 
             For Each oneValue In allData
                 oneKeyInfo = Split(oneValue.Key, "*")
+                ' Only this program's own values are taken: HKCU, under Software\ICanZoomit, and
+                ' never the install path or version that exports leave out.
+                If oneKeyInfo.Length <> 3 OrElse oneKeyInfo(0) <> "CU" OrElse Me.defaultKey.ContainsKey(oneValue.Key) OrElse
+                    (oneKeyInfo(1) <> "Software\ICanZoomit" AndAlso Not oneKeyInfo(1).StartsWith("Software\ICanZoomit\")) Then Continue For
                 ' An empty account ID writes values back to their stored paths.
                 If targetAccountID <> "" Then
                     oneKeyInfo(1) = Replace(oneKeyInfo(1), "Software\ICanZoomit", "Software\ICanZoomit\" & targetAccountID)

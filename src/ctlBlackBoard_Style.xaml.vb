@@ -80,9 +80,12 @@ Public Class ctlBlackBoard_Style
     End Set
   End Property
 
+  ''' <summary>
+  ''' The side the style panel opens to. The button stays on the control's own docked side.
+  ''' </summary>
   Public Property ExtendOrientation As HorizontalAlignment
     Get
-      Return btn_Setup.HorizontalAlignment
+      Return If(iconArea.Margin.Left > 0, HorizontalAlignment.Right, HorizontalAlignment.Left)
     End Get
     Set(value As HorizontalAlignment)
       btn_Setup.HorizontalAlignment = Me.HorizontalAlignment

@@ -104,6 +104,8 @@ Public Class Ctl_User
                 Me.bgColor.StrokeThickness = 2.0
                 Me.round.StrokeThickness = 7.0
                 Me.round.Stroke = New SolidColorBrush(Colors.GreenYellow)
+                ' A held hover fade would override the local value, so it is removed first.
+                labChar.BeginAnimation(OpacityProperty, Nothing)
                 labChar.Opacity = 1
             Else
                 Me.bgColor.StrokeThickness = 0.0

@@ -124,7 +124,7 @@ Public Class frmCanvas
     Private _CurrentNumerber As Integer = 1
     Private _IsAddCurrentNum As Boolean = True
 
-    Dim ClipDataParsing As DataParsing()
+    Shared ClipDataParsing As DataParsing()
 
 #End Region
 
@@ -287,6 +287,13 @@ Public Class frmCanvas
 
             inkCanvas1.DefaultDrawingAttributes.FitToCurve = IsFitToCurve
 
+            ' Applied before any start mode, because setting IsMakerMode reloads the marker width
+            ' and the marker alpha on top of the pen values above, and colour changes are ignored
+            ' once moving mode is on.
+            If ReadRegKey("CU", "Software\ICanZoomit", "isMaker", True) = "-1" Then
+                IsMakerMode = True
+            End If
+
             mainGrd.RenderTransform = CanvasScale
             Me.ForceCursor = True
             ' ForceCursor makes the custom pointer win over cursors set by child controls.
@@ -329,13 +336,6 @@ Public Class frmCanvas
 
             Else
                 Call ChangeWritingMode()
-            End If
-
-
-            ' Applied last, because setting IsMakerMode reloads the marker width and the marker
-            ' alpha on top of the pen values above.
-            If ReadRegKey("CU", "Software\ICanZoomit", "isMaker", True) = "-1" Then
-                IsMakerMode = True
             End If
 
 
@@ -794,6 +794,7 @@ Public Class frmCanvas
 
         imgBackground.Source = BitmapToBitmpaImage(LastWindowBgImage)
         ' A clone is used because Closing disposes screenImg.
+        screenImg.Dispose()
         screenImg = LastWindowBgImage.Clone
     End Sub
 
@@ -2257,7 +2258,7 @@ Label01:
     Private Sub StrokeToClipBoard()
         ClipDataParsing = PageWorker.StrokeToData(inkCanvas1.GetSelectedStrokes)
         ' The clipboard entry only marks that a copy exists. Paste rebuilds the strokes from
-        ' ClipDataParsing held in this window.
+        ' ClipDataParsing, which is shared, so a later canvas can paste them too.
         System.Windows.Forms.Clipboard.SetData("IcanZoomit_StrokeCopy", ClipDataParsing)
     End Sub
 
@@ -2750,7 +2751,7 @@ Label01:
                 If IsSaveFile Then
                     Dim fileName As String = GetSaveFileName(res.m65 & "(*.jpg)|*.jpg", "saveDraw", "", True)
                     If fileName <> "" Then
-                        bitmap.Save(fileName, System.Drawing.Imaging.ImageFormat.Png)
+                        bitmap.Save(fileName, System.Drawing.Imaging.ImageFormat.Jpeg)
                     End If
                 Else
 
@@ -2767,6 +2768,7 @@ Label01:
             End If
 
         Catch ex As Exception
+            If IsToolbarShow Then toolBarShowStatus(True, oldScrTop)
             MtrMsg(ex.Message)
         End Try
 

@@ -6,7 +6,7 @@ Public Class frmZoomit_Win11
     Private CurTable As New Hashtable
 
     Private Structure MouseIcon_Info
-        Public curImage As System.Windows.Media.Imaging.BitmapImage
+        Public curImage As System.Windows.Media.Imaging.BitmapSource
         Public hotSpot As POINT
         Public width As Double
         Public height As Double
@@ -56,6 +56,8 @@ Public Class frmZoomit_Win11
 
     Public Declare Function CopyIcon Lib "user32.dll" (hIcon As IntPtr) As IntPtr
     Public Declare Function GetIconInfo Lib "user32.dll" (hIcon As IntPtr, ByRef piconinfo As ICONINFO) As Boolean
+    Private Declare Function DestroyIcon Lib "user32.dll" (hIcon As IntPtr) As Boolean
+    Private Declare Function DeleteObject Lib "gdi32.dll" (hObject As IntPtr) As Boolean
 
 
     Private Sub frmZoomit_Win11_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
@@ -158,6 +160,7 @@ Public Class frmZoomit_Win11
         End If
 
         If Not (GetIconInfo(pics, icInfo)) Then
+            DestroyIcon(pics)
             Return Nothing
         End If
         ' These are written back through ByRef into the cache entry's hotSpot.
@@ -166,21 +169,21 @@ Public Class frmZoomit_Win11
 
         Using mouseMask As System.Drawing.Bitmap = System.Drawing.Bitmap.FromHbitmap(icInfo.hbmMask)
             ' A monochrome cursor has no colour bitmap. Its mask is twice as tall: the AND mask on
-            ' top and the XOR mask below. The loops read a 32x32 area from each half.
+            ' top and the XOR mask below. The loops read each square half in full.
             If (mouseMask.Height = mouseMask.Width * 2) Then
 
                 Fix_Mouse_Pointer_Color:
 
-                Dim resultBitmap As New System.Drawing.Bitmap(32, 32, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                Dim resultBitmap As New System.Drawing.Bitmap(mouseMask.Width, mouseMask.Width, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                 Dim blackColor As System.Drawing.Color = System.Drawing.Color.FromArgb(255, 0, 0, 0)
                 Dim whiteColor As System.Drawing.Color = System.Drawing.Color.FromArgb(255, 255, 255, 255)
                 Dim andColor As System.Drawing.Color
                 Dim xorColor As System.Drawing.Color
 
-                For i = 0 To 31
-                    For j = 0 To 31
+                For i = 0 To mouseMask.Width - 1
+                    For j = 0 To mouseMask.Width - 1
                         andColor = mouseMask.GetPixel(j, i)
-                        xorColor = mouseMask.GetPixel(j, i + 32)
+                        xorColor = mouseMask.GetPixel(j, i + mouseMask.Width)
 
                         ' AND white with XOR black leaves the screen unchanged, so it becomes
                         ' transparent. AND black draws the XOR colour. Pixels that would invert
@@ -202,11 +205,19 @@ Public Class frmZoomit_Win11
                     Next
                 Next
                 retImageSource = BitmapToBitmpaImage(resultBitmap)
+                resultBitmap.Dispose()
             Else
                 ' Colour cursors are converted through Icon, which keeps their own alpha.
                 Dim retBitmap As System.Drawing.Bitmap = System.Drawing.Icon.FromHandle(pics).ToBitmap
                 retImageSource = BitmapToBitmpaImage(retBitmap)
+                retBitmap.Dispose()
             End If
+
+            ' The copied icon and the bitmaps GetIconInfo made are the caller's to free; hbmColor
+            ' is zero for a monochrome cursor.
+            DestroyIcon(pics)
+            DeleteObject(icInfo.hbmMask)
+            DeleteObject(icInfo.hbmColor)
 
             Return retImageSource
         End Using

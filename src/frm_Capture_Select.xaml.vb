@@ -33,7 +33,8 @@ Public Class frm_Capture_Select
 
     Private Sub frm_Capture_Select_PreviewKeyUp(sender As Object, e As Input.KeyEventArgs) Handles Me.PreviewKeyUp
         If e.Key = Key.Escape Then
-            EndAreaSelect()
+            ' 취소: 선택 영역을 복사하지 않고 페이드아웃 후 창을 닫는다.
+            WpfStoryBoard.FadeInOutAnimation(mainGrd, 1, 0, 0.3, AddressOf StoryBoard_Callback, Media.Animation.FillBehavior.Stop)
         End If
     End Sub
 

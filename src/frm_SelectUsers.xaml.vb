@@ -29,6 +29,7 @@ Public Class frm_SelectUsers
                     AddUserIcon(Account)
                 End If
             Next
+            regKey.Close()
         End If
 
         ' maxW and maxH are only complete after every icon is added, so sizing must come last.
@@ -85,7 +86,7 @@ Public Class frm_SelectUsers
 
             AddHandler UserButton.Click, AddressOf User_Click
         Catch ex As Exception
-
+            MtrMsg(ex.Message)
         End Try
     End Sub
 

@@ -451,11 +451,11 @@ Public Class frm_Shotkey
 
         Try
             sKey = ReadRegKeyDefault("CU", "Software\ICanZoomit", "cursor_color03", "#00FF00")
-            Ell03.Fill = New SolidColorBrush(StringToMediaColor(sKey))
+            Ell03.Stroke = New SolidColorBrush(StringToMediaColor(sKey))
             EllColor03.SelectedColor = StringToMediaColor(sKey)
 
             sKey = ReadRegKeyDefault("CU", "Software\ICanZoomit", "cursor_color02", "#FFFFFF")
-            Ell02.Fill = New SolidColorBrush(StringToMediaColor(sKey))
+            Ell02.Stroke = New SolidColorBrush(StringToMediaColor(sKey))
             EllColor02.SelectedColor = StringToMediaColor(sKey)
 
             sKey = ReadRegKeyDefault("CU", "Software\ICanZoomit", "cursor_color01", "#FF0000")
@@ -480,7 +480,8 @@ Public Class frm_Shotkey
                 Case 175 : cur175.IsChecked = True
                 Case 200 : cur200.IsChecked = True
             End Select
-            ' Runs after the fills and opacities above, and it clears the outer and middle fills.
+            ' Runs after the colours and opacities above. The outer and middle rings are strokes,
+            ' as on the canvas cursor, so their fills are cleared.
             ' At 150 the outer ring is 45 wide with stroke 7.5, the middle is 30 wide with stroke
             ' 9.375, and the center is 11.25 wide.
             Call cursorSizeChange(CDbl(sKey))
@@ -522,8 +523,8 @@ Public Class frm_Shotkey
         If isFormLoad = True Then
             ' The picker that raised the event is matched by reference to its ellipse.
             If sender Is EllColor01 Then Ell01.Fill = New SolidColorBrush(CType(sender, SmallColorPicker).SelectedColor)
-            If sender Is EllColor02 Then Ell02.Fill = New SolidColorBrush(CType(sender, SmallColorPicker).SelectedColor)
-            If sender Is EllColor03 Then Ell03.Fill = New SolidColorBrush(CType(sender, SmallColorPicker).SelectedColor)
+            If sender Is EllColor02 Then Ell02.Stroke = New SolidColorBrush(CType(sender, SmallColorPicker).SelectedColor)
+            If sender Is EllColor03 Then Ell03.Stroke = New SolidColorBrush(CType(sender, SmallColorPicker).SelectedColor)
         End If
     End Sub
 
@@ -587,10 +588,10 @@ Public Class frm_Shotkey
         ' Resets only the controls. Nothing is written until Save.
         If MtrConfirmMsg(Localization.res.m85, MsgBoxStyle.YesNo) = MessageBoxResult.No Then Exit Sub
 
-        Ell03.Fill = New SolidColorBrush(StringToMediaColor("#00FF00"))
+        Ell03.Stroke = New SolidColorBrush(StringToMediaColor("#00FF00"))
         EllColor03.SelectedColor = StringToMediaColor("#00FF00")
 
-        Ell02.Fill = New SolidColorBrush(StringToMediaColor("#FFFFFF"))
+        Ell02.Stroke = New SolidColorBrush(StringToMediaColor("#FFFFFF"))
         EllColor02.SelectedColor = StringToMediaColor("#FFFFFF")
 
         Ell01.Fill = New SolidColorBrush(StringToMediaColor("#FF0000"))

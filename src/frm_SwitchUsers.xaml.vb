@@ -33,13 +33,14 @@ Public Class frm_SwitchUsers
                     AddUserIcon(name)
                 End If
             Next
+            pathKey.Close()
         End If
 
     End Sub
 
     Private Sub AddUserIcon(ByVal NameBase64 As String)
-        ' Any failure here, such as a name that is not valid Base64 or an unreadable colour, skips
-        ' this icon without a message.
+        ' Any failure here, such as a name that is not valid Base64, skips this icon and is
+        ' reported.
         Try
             Dim name As String = Base64Decode(NameBase64)
             Dim initial As String = Strings.Left(name, 1)
@@ -48,14 +49,14 @@ Public Class frm_SwitchUsers
             nameBtn.InitialColor = initialColor
             ' Inserting before the last child keeps the current last child at the end of the
             ' panel. On an empty panel the index is -1, Insert throws, and the Catch drops the
-            ' icon.
+            ' icon with a message.
             userArea.Children.Insert(userArea.Children.Count - 1, nameBtn)
             AddHandler nameBtn.Click, AddressOf User_Click
             ' Highlights the account that is signed in now. MyAccountID holds the Base64 form, the
             ' same form as NameBase64.
             If NameBase64 = MyAccountID Then nameBtn.Selected = True
         Catch ex As Exception
-
+            MtrMsg(ex.Message)
         End Try
     End Sub
 
@@ -116,7 +117,11 @@ Public Class frm_SwitchUsers
         If isNew Then
             If txtUserName.Text = "" Then MtrMsg(Localization.res.m188) : Exit Sub
             If txtUserName.Text = "default" Then MtrMsg(Localization.res.m189) : Exit Sub
-            If ReadRegKey("CU", "Software\ICanZoomit\account", userName, False) <> "" Then MtrMsg(Localization.res.m189) : Exit Sub
+            ' An account without a password is stored as an empty value, so the name itself is
+            ' looked for.
+            Using accounts As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ICanZoomit\account")
+                If accounts.GetValue(userName) IsNot Nothing Then MtrMsg(Localization.res.m189) : Exit Sub
+            End Using
         End If
 
         If Not chkNoPwd.IsChecked Then
@@ -247,6 +252,12 @@ Public Class frm_SwitchUsers
         If loginName.Content = "default" Then MtrMsg("[default] " & Localization.res.m202) : Exit Sub
         ' The account that is signed in cannot delete itself.
         If usrName = MyAccountID Then MtrMsg(Localization.res.m203) : Exit Sub
+        ' As for editing, another account's password must be entered first.
+        Dim pwd As String = ReadRegKey("CU", "Software\ICanZoomit\account", usrName, False)
+        If pwd <> "" Then
+            If loginPwd.Password = "" Then MtrMsg("[" & loginName.Content & "] " & Localization.res.m196) : Exit Sub
+            If pwd <> getSHA256Encrypt(loginPwd.Password) Then MtrMsg("[" & loginName.Content & "] " & Localization.res.m197) : Exit Sub
+        End If
 
         Dim ret As Integer = MsgBox(Localization.res.m206, MsgBoxStyle.YesNo)
         If ret = MsgBoxResult.No Then Exit Sub

@@ -302,7 +302,12 @@ Partial Public Class frmZoom
     End Sub
 
     Private Sub frmZoom_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-
+        ' A close that did not come through MyExit (the user, or an error handler calling Close)
+        ' is put off and redone by MyExit, so the loop stops and the magnifier is released first.
+        If Not IsZoomStop Then
+            e.Cancel = True
+            Dispatcher.BeginInvoke(New Action(AddressOf MyExit))
+        End If
     End Sub
 
     Public Property Magnification() As Single
@@ -325,7 +330,8 @@ Partial Public Class frmZoom
                     Exit Property
                 Else
                     ' Pausing stops the background loop from using hwndMag and captureRect while
-                    ' they are replaced.
+                    ' they are replaced; a pause the caller had set is kept afterwards.
+                    Dim wasPaused As Boolean = IsZoomPause
                     IsZoomPause = True
                     _Magnification = value
                     SetInitSize()
@@ -351,7 +357,7 @@ Partial Public Class frmZoom
                         DestroyWindow(ptr)
 
                     End If
-                    IsZoomPause = False
+                    IsZoomPause = wasPaused
 
                 End If
             Catch ex As Exception
@@ -481,16 +487,17 @@ Partial Public Class frmZoom
             IsZoomStop = True
             MagShowSystemCursor(True)
 
-            If initMag Then
-                MagUninitialize()
-            End If
-
             ' Waits, in 100 ms steps, for the background loop to see IsZoomStop and clear
-            ' IsProcessing. Exceptions are swallowed so Close always runs.
+            ' IsProcessing, so the magnifier is released only once the loop no longer uses it.
+            ' Exceptions are swallowed so Close always runs.
             Do While (IsProcessing)
                 MyDoEvents()
                 System.Threading.Thread.Sleep(100)
             Loop
+
+            If initMag Then
+                MagUninitialize()
+            End If
         Catch ex As Exception
 
         End Try
@@ -521,11 +528,13 @@ Partial Public Class frmZoom
                     Exit Sub
                 End If
 
+                ' Set before the task starts, so an exit requested before it runs still waits
+                ' for it and its stop request is not reset.
+                IsProcessing = True
+                IsZoomStop = False
                 Task.Factory.StartNew(Sub()
                                           Dim strErr As String = ""
                                           Try
-                                              IsProcessing = True
-                                              IsZoomStop = False
                                               ' Polls about every 10 ms until IsZoomStop is set.
                                               ' Updates are skipped while paused, and topmost is
                                               ' re-asserted after each successful source update.
@@ -550,14 +559,14 @@ Partial Public Class frmZoom
                                               strErr = ex.Message
                                           End Try
 
-                                          ' Whether the loop ended by a stop or by an exception,
-                                          ' the error is reported and MyExit is run on the UI
-                                          ' thread.
+                                          ' A loop ended by an exception has its error reported and
+                                          ' MyExit run on the UI thread. A loop ended by a stop was
+                                          ' stopped by MyExit, which closes the window itself.
                                           Application.Current.Dispatcher.Invoke(DispatcherPriority.Background, New Action(Sub()
                                                                                                                               If Not strErr = "" Then
                                                                                                                                   RaiseEvent ZoomError(Me, -1031, strErr)
+                                                                                                                                  MyExit()
                                                                                                                               End If
-                                                                                                                              MyExit()
                                                                                                                           End Sub))
 
                                       End Sub)

@@ -23,6 +23,7 @@ Partial Public Class monitor_toolbar
         End Get
         Set(value As Int32)
             _SetMonitorCount = value
+            wrapArea.Children.Clear()
             For i As Integer = 1 To value Step 1
                 ' The number is written into the template before cloning so each clone shows its
                 ' own 1-based index.

@@ -22,6 +22,9 @@ Public Class screenCaptureGDI
     Private Shared Function CreateCompatibleDC(ByVal hdc As IntPtr) As IntPtr
     End Function
     <DllImport("gdi32.dll")> _
+    Private Shared Function DeleteDC(ByVal hdc As IntPtr) As Boolean
+    End Function
+    <DllImport("gdi32.dll")> _
     Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
     End Function
     <DllImport("gdi32.dll")> _
@@ -50,13 +53,15 @@ Public Class screenCaptureGDI
         Dim bmp As IntPtr = CreateCompatibleBitmap(desktopWindowHandle, captureArea.Width, captureArea.Height)
 
         ' The bitmap must be selected into the memory DC before BitBlt, or the copy has no target.
-        SelectObject(dc, bmp)
+        Dim oldBmp As IntPtr = SelectObject(dc, bmp)
         BitBlt(dc, 0, 0, captureArea.Width, captureArea.Height, desktopWindowHandle, captureArea.X, captureArea.Y, SRCCOPY)
+        ' A bitmap still selected into a DC cannot be deleted, so the DC gets its own one back.
+        SelectObject(dc, oldBmp)
         ' This copies the pixels into a new image, so the GDI bitmap can be deleted right after.
         Dim ImgSource As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(bmp, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
         DeleteObject(bmp)
         ReleaseDC(IntPtr.Zero, desktopWindowHandle)
-        ReleaseDC(IntPtr.Zero, dc)
+        DeleteDC(dc)
         Return ImgSource
     End Function
 
@@ -65,15 +70,17 @@ Public Class screenCaptureGDI
         Dim dc As IntPtr = CreateCompatibleDC(desktopWindowHandle)
         Dim bmp As IntPtr = CreateCompatibleBitmap(desktopWindowHandle, captureArea.Width, captureArea.Height)
 
-        SelectObject(dc, bmp)
+        Dim oldBmp As IntPtr = SelectObject(dc, bmp)
         BitBlt(dc, 0, 0, captureArea.Width, captureArea.Height, desktopWindowHandle, captureArea.X, captureArea.Y, SRCCOPY)
+        ' A bitmap still selected into a DC cannot be deleted, so the DC gets its own one back.
+        SelectObject(dc, oldBmp)
 
         ' FromHbitmap makes its own copy. The GDI handle still has to be freed below.
         Dim bmpA As Drawing.Bitmap = Drawing.Bitmap.FromHbitmap(bmp)
 
         DeleteObject(bmp)
         ReleaseDC(IntPtr.Zero, desktopWindowHandle)
-        ReleaseDC(IntPtr.Zero, dc)
+        DeleteDC(dc)
 
         Return bmpA
     End Function

@@ -52,7 +52,8 @@ Public Class slide_toolbar
     End Sub
 
     Private Sub thumb_MouseMove(sender As Object, e As MouseEventArgs) Handles thumb.MouseMove
-        If e.LeftButton <> MouseButtonState.Pressed Then
+        ' Only a drag that began with a press on the dot moves it.
+        If e.LeftButton <> MouseButtonState.Pressed OrElse Not thumb.IsMouseCaptured Then
             Return
         End If
 

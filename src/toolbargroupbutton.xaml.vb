@@ -108,21 +108,21 @@ Public Class toolbarGroupButton
     ''' </summary>
     Public ReadOnly Property GetFirstButtonName As String
         Get
-            ' Requires at least one child, and the first child must be a toolbarButton.
-            Return CType(Me.StackArea.Children(0), toolbarButton).Name
+            ' Requires at least one child.
+            Return CType(Me.StackArea.Children(0), FrameworkElement).Name
         End Get
     End Property
 
     ''' <summary>
     ''' 將指定按鈕移置第一個顯示的按鈕位置上
     ''' </summary>
-    Public Sub MoveFirst(ByVal targetButton As toolbarButton)
+    Public Sub MoveFirst(ByVal targetButton As FrameworkElement)
         ' Restores order first. If the current first button was added at index i > 0, it goes back
         ' to i. Example: added A,B,C, shown C,A,B. MoveFirst(B) restores A,B,C, then gives B,A,C.
         For i As Integer = 0 To _ButtonNames.Length - 1
-            If CType(Me.StackArea.Children(0), toolbarButton).Name = _ButtonNames(i) Then
+            If CType(Me.StackArea.Children(0), FrameworkElement).Name = _ButtonNames(i) Then
                 If i <= 0 Then Exit For
-                Dim temptBtn As toolbarButton = Me.StackArea.Children(0)
+                Dim temptBtn As UIElement = Me.StackArea.Children(0)
                 Me.StackArea.Children.RemoveAt(0) '先移除原本的優先顯示按鈕
                 Me.StackArea.Children.Insert(i, temptBtn) '將原本的優先顯示按鈕放至原本其屬之的空間內
                 Exit For

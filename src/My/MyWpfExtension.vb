@@ -93,13 +93,17 @@ Namespace My
                     Else
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable()
                     End If
-                    ' The type is recorded before New T() runs, since the constructor is what may
+                    ' The type is recorded while New T() runs, since the constructor is what may
                     ' re-enter.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
 
                     ' The New constraint on T requires a public parameterless constructor for
                     ' every window reached this way.
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
 
                 Else
                     Return Instance

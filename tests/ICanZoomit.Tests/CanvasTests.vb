@@ -125,6 +125,41 @@ Public Class CanvasTests
     End Sub
 
     <Fact>
+    Public Sub Lines_KeepTheirDotsAndRoundEndsWhenRecoloured()
+        TestAccount.RunSta(
+            Sub()
+                Dim line As New Stroke_Line(Points(0, 0, 40, 30), New DrawingAttributes)
+                ' As frmCanvas tags a line drawn with Alt: its vertex count, then "dash,arrow".
+                line.AddPropertyData(Guid.NewGuid, 2)
+                line.AddPropertyData(Guid.NewGuid, "1,0")
+                line.ChangeColor = Colors.Blue
+                Dim drawing As New DrawingGroup
+                Using dc As DrawingContext = drawing.Open()
+                    line.Draw(dc)
+                End Using
+                Dim pen As Pen = drawing.Children.OfType(Of GeometryDrawing).First.Pen
+                Assert.Equal(DashStyles.Dot.Dashes, pen.DashStyle.Dashes)
+                Assert.Equal(PenLineCap.Round, pen.StartLineCap)
+                Assert.Equal(PenLineCap.Round, pen.EndLineCap)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Zoom_ShowsTheFrozenScreenBehindTheInk()
+        Using account As New TestAccount
+            TestAccount.RunSta(
+                Sub()
+                    Dim canvas As New frmCanvas(0, False)
+                    ' Loading sets the captured screen as the background; a failure there would
+                    ' end in a message box, which needs the running program.
+                    canvas.RaiseEvent(New RoutedEventArgs(FrameworkElement.LoadedEvent))
+                    Dim background As Imaging.BitmapSource = canvas.imgBackground.Source
+                    Assert.Equal(Forms.Screen.AllScreens(0).Bounds.Width, background.PixelWidth)
+                End Sub)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Blackboard_KeepsEachBoardsInkApartFromTheScreen()
         Using account As New TestAccount
             TestAccount.RunSta(

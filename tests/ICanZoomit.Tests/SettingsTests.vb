@@ -61,8 +61,40 @@ Public Class SettingsTests
                 Assert.Equal(New Byte() {1, 2, 3}, ReadRegKeyBinary("CU", Root, "canvasShotkey"))
                 Assert.Equal(4, ReadRegKey("CU", Root & "\blackboard", "count"))
             End Using
+
+            ' A file that can't be written is reported like the other errors; the report needs
+            ' the running program.
+            IO.File.SetAttributes(file, IO.FileAttributes.ReadOnly)
+            Assert.Throws(Of NullReferenceException)(Sub() settings.RegistryInfoExport(Root & "\" & source.Id, file))
+            IO.File.SetAttributes(file, IO.FileAttributes.Normal)
         End Using
         IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub DefaultAccount_GetsItsColourOnAFirstStart()
+        Dim defaultAccount As String = Root & "\" & Base64Encode("default")
+        Dim kept As Object = ReadRegKey("CU", defaultAccount, "InitialColor", False)
+        Try
+            ' As on a first start: the top level holds only the install path and version.
+            DeleteRegKey("CU", defaultAccount, "InitialColor", False)
+            WriteRegKey("CU", Root, "ver", "0.722", False)
+            Call New Registry_Import_Export().CreateDefaultAccountRegistryInfo()
+            Assert.Equal("#ff000000", ReadRegKey("CU", defaultAccount, "InitialColor", False))
+        Finally
+            If kept <> "" Then WriteRegKey("CU", defaultAccount, "InitialColor", kept, False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AboutWindow_IsBuiltAgainAfterBeingDropped()
+        TestAccount.RunSta(
+            Sub()
+                Dim windows = Global.ICanZoomit.My.MyWpfExtension.Windows
+                Dim first As frm_ProgramInfo = windows.frm_ProgramInfo
+                windows.frm_ProgramInfo = Nothing
+                Assert.NotSame(first, windows.frm_ProgramInfo)
+            End Sub)
     End Sub
 
 End Class

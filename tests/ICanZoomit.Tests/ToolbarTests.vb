@@ -30,4 +30,19 @@ Public Class ToolbarTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ReorderingGroup_TakesAnyKindOfButtonFirst()
+        TestAccount.RunSta(
+            Sub()
+                Dim group As New toolbarGroupButton(True, False)
+                Dim swatch As New colorButton With {.Name = "swatch"}
+                Dim pen As New toolbarButton With {.Name = "pen"}
+                group.AddButton = swatch
+                group.AddButton = pen
+                group.MoveFirst(pen)
+                Assert.Equal("pen", group.GetFirstButtonName)
+                Assert.Same(swatch, group.StackArea.Children(1))
+            End Sub)
+    End Sub
+
 End Class
