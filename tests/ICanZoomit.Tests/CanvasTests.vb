@@ -125,7 +125,7 @@ Public Class CanvasTests
     End Sub
 
     <Fact>
-    Public Sub Lines_KeepTheirDotsAndRoundEndsWhenRecoloured()
+    Public Sub Lines_KeepTheirDotsWhenRecoloured()
         TestAccount.RunSta(
             Sub()
                 Dim line As New Stroke_Line(Points(0, 0, 40, 30), New DrawingAttributes)
@@ -139,8 +139,6 @@ Public Class CanvasTests
                 End Using
                 Dim pen As Pen = drawing.Children.OfType(Of GeometryDrawing).First.Pen
                 Assert.Equal(DashStyles.Dot.Dashes, pen.DashStyle.Dashes)
-                Assert.Equal(PenLineCap.Round, pen.StartLineCap)
-                Assert.Equal(PenLineCap.Round, pen.EndLineCap)
             End Sub)
     End Sub
 

@@ -72,6 +72,29 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub NewAccount_CannotTakeTheNameOfAnAccountWithoutPassword()
+        Using existing As New TestAccount
+            WriteRegKey("CU", Root & "\account", existing.Id, "", False)
+            WriteRegKey("CU", Root & "\" & existing.Id, "InitialColor", "#112233", False)
+            Try
+                TestAccount.RunSta(
+                    Sub()
+                        Dim form As New frm_SwitchUsers
+                        form.txtUserName.Text = Base64Decode(existing.Id)
+                        form.txtUserName.Foreground = New Media.SolidColorBrush(Media.Colors.Red)
+                        form.chkNoPwd.IsChecked = True
+                        ' The refusal is a message box, which needs the running program.
+                        Assert.Throws(Of NullReferenceException)(
+                            Sub() form.btnReg.RaiseEvent(New MouseButtonEventArgs(Mouse.PrimaryDevice, 0, MouseButton.Left) With {.RoutedEvent = UIElement.PreviewMouseLeftButtonUpEvent}))
+                    End Sub)
+                Assert.Equal("#112233", ReadRegKey("CU", Root & "\" & existing.Id, "InitialColor", False))
+            Finally
+                DeleteRegKey("CU", Root & "\account", existing.Id, False)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DefaultAccount_GetsItsColourOnAFirstStart()
         Dim defaultAccount As String = Root & "\" & Base64Encode("default")
         Dim kept As Object = ReadRegKey("CU", defaultAccount, "InitialColor", False)
