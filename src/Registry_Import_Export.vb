@@ -121,7 +121,7 @@ Public Class Registry_Import_Export
                 oneKeyInfo = Split(oneValue.Key, "*")
                 ' Only this program's own values are taken: HKCU, under Software\ICanZoomit, and
                 ' never the install path or version that exports leave out.
-                If oneKeyInfo.Length <> 3 OrElse oneKeyInfo(0) <> "CU" OrElse Me.defaultKey.ContainsKey(oneValue.Key) OrElse
+                If oneKeyInfo(0) <> "CU" OrElse Me.defaultKey.ContainsKey(oneValue.Key) OrElse
                     (oneKeyInfo(1) <> "Software\ICanZoomit" AndAlso Not oneKeyInfo(1).StartsWith("Software\ICanZoomit\")) Then Continue For
                 ' An empty account ID writes values back to their stored paths.
                 If targetAccountID <> "" Then
