@@ -381,15 +381,15 @@ Partial Public Class frmZoom
             If hwndMag = IntPtr.Zero Then Exit Property
             If value = True Then
                 If _IsWin11Mode Then
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177284)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE Or MS_INVERTCOLORS)
                 Else
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177285)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE Or MS_SHOWMAGNIFIEDCURSOR Or MS_INVERTCOLORS)
                 End If
             Else
                 If _IsWin11Mode Then
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177280)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE)
                 Else
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177281)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE Or MS_SHOWMAGNIFIEDCURSOR)
                 End If
             End If
             _InvertColor = value
@@ -436,17 +436,17 @@ Partial Public Class frmZoom
 
             If value Then
                 If InvertColor Then
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177285)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE Or MS_SHOWMAGNIFIEDCURSOR Or MS_INVERTCOLORS)
                 Else
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177281)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE Or MS_SHOWMAGNIFIEDCURSOR)
 
                 End If
 
             Else
                 If InvertColor Then
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177284)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE Or MS_INVERTCOLORS)
                 Else
-                    SetWindowLongPtr(hwndMag, GWL_STYLE, 1342177280)
+                    SetWindowLongPtr(hwndMag, GWL_STYLE, WS_CHILD Or WS_VISIBLE)
 
                 End If
 
@@ -454,7 +454,7 @@ Partial Public Class frmZoom
             ' The style change takes effect with the next source update, after which the topmost
             ' window is raised again.
             If MagSetWindowSource(hwndMag, captureRect) Then
-                SetWindowPos(TopMostFormHwnd, HWND_TOPMOST, -0, -0, -0, -0, _
+                SetWindowPos(TopMostFormHwnd, HWND_TOPMOST, 0, 0, 0, 0, _
                              SWP_NOSIZE Or SWP_NOMOVE Or SWP_NOACTIVATE)
 
 
@@ -542,7 +542,7 @@ Partial Public Class frmZoom
                                                   If Not IsZoomPause Then
                                                       captureRect = UpdateMaginifier()
                                                       If MagSetWindowSource(hwndMag, captureRect) Then
-                                                          SetWindowPos(TopMostFormHwnd, HWND_TOPMOST, -0, -0, -0, -0, _
+                                                          SetWindowPos(TopMostFormHwnd, HWND_TOPMOST, 0, 0, 0, 0, _
                                                              SWP_NOSIZE Or SWP_NOMOVE Or SWP_NOACTIVATE)
 
 
@@ -598,8 +598,6 @@ Partial Public Class frmZoom
                                                       MyHwnd, IntPtr.Zero, hInst, IntPtr.Zero)
         End If
 
-        Dim magClientRect As New RECT
-        GetClientRect(hwndMagTemp, magClientRect)
         ' A zero handle gets no transform; callers must check for zero.
         If hwndMagTemp <> IntPtr.Zero Then
             Dim matrix As New Transformation(_Magnification)
@@ -650,11 +648,8 @@ Partial Public Class frmZoom
         End If
 
         Dim mp As POINT = New POINT()
-        Dim mps As POINT = New POINT()
         Dim brect As RECT = New RECT()
         GetCursorPos(mp)
-        mps = mp
-        ScreenToClient(MyHwnd, mps)
         brect = captureRect
 
         ' The system cursor is shown whenever the pointer is off this monitor and hidden while it
@@ -679,15 +674,15 @@ Partial Public Class frmZoom
             ' The view pans only when the pointer comes within the margin of an edge, and then by
             ' just enough to leave the pointer one margin inside that edge.
             If (mp.x < (brect.left + MarginW)) Then
-                brect.left = CType(mp.x - MarginW, Integer)
+                brect.left = mp.x - MarginW
             ElseIf ((mp.x + MarginW) > brect.right) Then
-                brect.left += CType(mp.x - brect.right + MarginW, Integer)
+                brect.left += mp.x - brect.right + MarginW
             End If
 
             If (mp.y < (brect.top + MarginH)) Then
-                brect.top = CType(mp.y - MarginH, Integer)
+                brect.top = mp.y - MarginH
             ElseIf ((mp.y + MarginH) > brect.bottom) Then
-                brect.top += CType(mp.y - brect.bottom + MarginH, Integer)
+                brect.top += mp.y - brect.bottom + MarginH
             End If
         End If
 
