@@ -616,19 +616,16 @@ Public Class MainWindow
             Return False
         End If
 
-        Dim intKeyCode As Integer
         Dim strKeyValue As String
         Dim shotKeyValue As String
 
         Try
-            intKeyCode = vkCode
-
-            strKeyValue = CType(intKeyCode, System.Windows.Forms.Keys).ToString
+            strKeyValue = CType(vkCode, System.Windows.Forms.Keys).ToString
             shotKeyValue = inputKeyToShotKey(strKeyValue)
 
             ' 기능키에 해당하는 단축키가 눌려진 경우라면.
             Select Case shotKeyValue
-                Case FncKeyTable("Zoom"), FncKeyTable("Draw"), FncKeyTable("LiveZoom"), FncKeyTable("InvertColor"), FncKeyTable("Timer"), shotKeyValue = "0,-1,0,Down"
+                Case FncKeyTable("Zoom"), FncKeyTable("Draw"), FncKeyTable("LiveZoom"), FncKeyTable("InvertColor"), FncKeyTable("Timer")
                     If Math.Abs(Environment.TickCount - TickTimer) < 1000 Then Return True
                     If IsFunctionFormStarting Then Return True
 

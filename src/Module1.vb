@@ -78,7 +78,7 @@ Module Module1
     End Function
 
     Public Function BitmapToBitmpaImage(ByRef fBit As System.Drawing.Bitmap) As BitmapImage
-        Dim bi3 As New BitmapImage
+        Dim bi3 As BitmapImage
         Using ms As New MemoryStream()
             fBit.Save(ms, ImageFormat.Png)
             bi3 = MemStreamToBitmapImage(ms)
@@ -158,8 +158,6 @@ Module Module1
 
     Public Function Base64Encode(ByVal data As String) As String
         Try
-            Dim encData_byte(data.Length - 1) As Byte
-
             Return System.Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(data))
 
         Catch ex As System.Exception
@@ -262,7 +260,7 @@ Module Module1
         ' The folder is stored only when the user confirms; Cancel returns "".
         If saveDlg.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             fName = saveDlg.FileName
-            Dim r = WriteRegKey("CU", "Software\ICanZoomit\savePath", saveCode, Get_fullPathToPathName(fName))
+            WriteRegKey("CU", "Software\ICanZoomit\savePath", saveCode, Get_fullPathToPathName(fName))
         End If
         saveDlg.Dispose()
         Return fName
@@ -286,7 +284,7 @@ Module Module1
         openDlg.CheckFileExists = True
         If openDlg.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             fName = openDlg.FileName
-            Dim r = WriteRegKey("CU", "Software\ICanZoomit\pathInfo", saveCode, Get_fullPathToPathName(fName))
+            WriteRegKey("CU", "Software\ICanZoomit\pathInfo", saveCode, Get_fullPathToPathName(fName))
         End If
         openDlg.Dispose()
         Return fName

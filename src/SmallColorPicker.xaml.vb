@@ -210,8 +210,4 @@ Public Class SmallColorPicker
         Picker.Items.Add(can)
     End Sub
 
-    Private Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T
-        target = value
-        Return value
-    End Function
 End Class

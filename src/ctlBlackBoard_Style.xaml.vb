@@ -145,7 +145,6 @@ Public Class ctlBlackBoard_Style
   End Sub
 
   Private Sub Ani_Completed(sender As Object, e As EventArgs)
-    Dim sw As Double = Me.iconArea.Width
   End Sub
 
   Private Sub icon_MouseEnter(sender As Object, e As MouseEventArgs)

@@ -44,8 +44,6 @@ Public Class frmCanvas
     Dim penWidthStep As Integer = 1
     Dim textSizeStep As Integer = 2
 
-    Dim scrRatio As Double = 0.1
-
     Dim penColor As Brush
 
     Private _penWidth As Double
@@ -97,8 +95,6 @@ Public Class frmCanvas
     Private mGridSize As System.Drawing.Size
     Private mGridScale As Double = 1      ' value=1 means 100% size and extension of main-grid
     Private mFormSize As System.Drawing.Size
-
-    Dim checkRect As Rect
 
     Dim Mouse_Down_Pos As Point
 
@@ -1802,7 +1798,7 @@ Label01:
 
         ElseIf CanvasEditingMode = InkCanvasEditingMode.Select Then
             If inkCanvas1.GetSelectedStrokes.Count = 1 Then
-                If inkCanvas1.GetSelectedStrokes(0).GetType.Name.ToString = "textStroke" Then
+                If inkCanvas1.GetSelectedStrokes(0).GetType.Name = "textStroke" Then
 
                     ' Two mouse-ups less than 500 ms apart on a single selected text stroke count
                     ' as a double-click and reopen it for editing.
@@ -2048,7 +2044,7 @@ Label01:
 #Region "Init Text Input Mode"
     Private Sub DrawTextMode(Optional ByVal fText As String = "", Optional ByVal isCenter As Boolean = False, Optional ByVal txtPos As Point = Nothing)
         Dim tmpPos As Point = Mouse.GetPosition(inkCanvas1)
-        Dim txt As New TextBox
+        Dim txt As TextBox
 
         ' Nothing for a Point is 0,0, so a requested position of exactly 0,0 counts as absent and
         ' the mouse position is used.

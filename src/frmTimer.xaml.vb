@@ -6,7 +6,6 @@ Imports System.Windows.Media.Imaging
 Imports System.Windows.Threading
 
 Partial Public Class frmTimer
-    Private screenIndex As Integer
     Private screenRect As Rect
     Private timerValue As Integer
     Private IsExpairTime As Boolean
@@ -143,7 +142,7 @@ Partial Public Class frmTimer
         If timerValue > 0 Then
             ' Shows the starting time at once; the timer task needs at least 500 ms for its first
             ' update.
-            Dim min As Integer = CInt(timerValue \ 60)
+            Dim min As Integer = timerValue \ 60
             Dim sec As Integer = timerValue Mod 60
             labRemain.Content = min.ToString & ":" & StrLen(sec.ToString, 2)
         End If
@@ -334,12 +333,6 @@ Partial Public Class frmTimer
                         bHotKey = True
                     Case "L"
                         ChangeColor(Colors.Lime)
-                        bHotKey = True
-                    Case "W"
-                        ChangeColor(Colors.White)
-                        bHotKey = True
-                    Case "K"
-                        ChangeColor(Colors.Black)
                         bHotKey = True
                 End Select
             End If

@@ -82,7 +82,7 @@ Public Class frmZoomit_Win11
     Private Sub ShowMouseCursor()
         IsTaskStop = False
         MyHwnd = New System.Windows.Interop.WindowInteropHelper(Me).Handle
-        Dim ts = System.Threading.Tasks.Task.Factory.StartNew(
+        System.Threading.Tasks.Task.Factory.StartNew(
             Sub()
                 Dim curInfo As New CURSORINFO
                 Do Until IsTaskStop
@@ -171,8 +171,6 @@ Public Class frmZoomit_Win11
             ' A monochrome cursor has no colour bitmap. Its mask is twice as tall: the AND mask on
             ' top and the XOR mask below. The loops read each square half in full.
             If (mouseMask.Height = mouseMask.Width * 2) Then
-
-                Fix_Mouse_Pointer_Color:
 
                 Dim resultBitmap As New System.Drawing.Bitmap(mouseMask.Width, mouseMask.Width, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                 Dim blackColor As System.Drawing.Color = System.Drawing.Color.FromArgb(255, 0, 0, 0)

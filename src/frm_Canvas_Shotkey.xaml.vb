@@ -71,8 +71,6 @@ Public Class frm_Canvas_Shotkey
 
     Private Sub HotkeyChange(sender As Object, isCtrl As Boolean, isShift As Boolean, isAlt As Boolean, charStr As String, OrgKeyValue As String)
         Try
-            Dim KeyStr As String = HotkeyEncode(isCtrl, isShift, isAlt, charStr)
-
             ' 중복된 단축키 동시에 변경되지 않도록 전부 체크 ... 2016.04.16
             CheckDuplicateShotKey()
         Catch ex As Exception

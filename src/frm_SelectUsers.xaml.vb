@@ -13,7 +13,6 @@ Public Class frm_SelectUsers
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        Dim Ctl As New Ctl_User
         loginArea.Visibility = Windows.Visibility.Hidden
         ' Default user
         AddUserIcon(Base64Encode("default"))

@@ -23,8 +23,6 @@ Public Class slide_toolbar
         Dim delta = maxPos - minPos
         ' 49 steps give values 1 to 50, and 164 / 49 is about 3.35 per step.
         oneStepValue = delta / 49
-
-        Return
     End Sub
 
     Public Sub SetSlideValue(value As Double)

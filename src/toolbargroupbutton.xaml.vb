@@ -165,7 +165,6 @@ Public Class toolbarGroupButton
                 If Me.ActualWidth < 50 Then
                     RaiseEvent ChangeExtendStatus(Me, True)
                     WidthAnimation(Me, Me.ActualWidth, Me.GroupButtonWidth, 0.2, , FillBehavior.HoldEnd)
-                    OnlyToolbarVals = False
                 End If
             Case Else
                 If toolbar_IsHoverMode = False Then
