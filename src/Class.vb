@@ -53,7 +53,7 @@ Public Class Stroke_Ellipse
         End If
     End Sub
 
-    Private Sub Stroke_Line_PropertyDataChanged(sender As Object, e As System.Windows.Ink.PropertyDataChangedEventArgs) Handles MyBase.PropertyDataChanged
+    Private Sub Stroke_Ellipse_PropertyDataChanged(sender As Object, e As System.Windows.Ink.PropertyDataChangedEventArgs) Handles MyBase.PropertyDataChanged
         ' Reacts only while the stroke carries exactly two property data entries. NewValue 0 gives
         ' a solid pen and any other integer a {2,2} dash, measured in pen thicknesses. A
         ' non-numeric value is swallowed and leaves the style unchanged.
@@ -130,8 +130,8 @@ Public Class Stroke_Line
             ep = getPointFromAngle(st, ep, -ang)
             ang = ang / 3
             ang = Math.Round(ang) * 3
-            Dim aaa As Double = Math.Abs(ang)
-            If aaa = 0 OrElse aaa = 90 OrElse aaa = 180 OrElse aaa = 270 Then
+            Dim absAngle As Double = Math.Abs(ang)
+            If absAngle = 0 OrElse absAngle = 90 OrElse absAngle = 180 OrElse absAngle = 270 Then
                 ep = getPointFromAngle(st, ep, ang)
                 StylusPoints(StylusPoints.Count - 1) = New StylusPoint(ep.X, ep.Y)
             End If
@@ -150,12 +150,12 @@ Public Class Stroke_Line
                     Dim arrowWidth As Single = penArrow.Thickness * 3
                     Dim points As Point()
                     ' nx and ny become the unit direction from p1 to p2. When both points
-                    ' coincide, sum is 0 and the division yields NaN rather than an exception.
+                    ' coincide, magnitude is 0 and the division yields NaN rather than an exception.
                     Dim nx As Single = (p2.X - p1.X)
                     Dim ny As Single = (p2.Y - p1.Y)
-                    Dim sum As Single = Math.Sqrt(nx * nx + ny * ny)
-                    nx = nx / sum
-                    ny = ny / sum
+                    Dim magnitude As Single = Math.Sqrt(nx * nx + ny * ny)
+                    nx = nx / magnitude
+                    ny = ny / magnitude
                     If (arrowWidth < 5) Then
                         arrowWidth = 5
                     End If
@@ -290,7 +290,7 @@ Public Class Stroke_Tetragon
         End If
     End Sub
 
-    Private Sub Stroke_Line_PropertyDataChanged(sender As Object, e As System.Windows.Ink.PropertyDataChangedEventArgs) Handles MyBase.PropertyDataChanged
+    Private Sub Stroke_Tetragon_PropertyDataChanged(sender As Object, e As System.Windows.Ink.PropertyDataChangedEventArgs) Handles MyBase.PropertyDataChanged
         If Me.GetPropertyDataIds.Count = 2 Then
             Try
                 If CInt(e.NewValue) = 0 Then

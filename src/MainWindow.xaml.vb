@@ -596,8 +596,8 @@ Public Class MainWindow
 
     End Sub
 
-    Private Function IsCheckProgramRUN(ByVal mutexName As String) As Boolean
-        If Process.GetProcessesByName(mutexName).Length > 1 Then
+    Private Function IsCheckProgramRUN(ByVal processName As String) As Boolean
+        If Process.GetProcessesByName(processName).Length > 1 Then
             Return False
         End If
 
@@ -1140,7 +1140,7 @@ Public Class MainWindow
         If retValue = "" Then retValue = "100"
 
         Try
-            isTouchDistance = retValue
+            touchGestureDistance = retValue
         Catch ex As Exception
 
         End Try

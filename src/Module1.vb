@@ -44,7 +44,7 @@ Module Module1
     Public isPenOnly As Boolean = False
     Public isTouchMove As Boolean = False
     Public isTouchZoom As Boolean = False
-    Public isTouchDistance As Double = 100
+    Public touchGestureDistance As Double = 100
     Public penHeigthRatio As Double = 1
     Public penHeigthHighLighter As Boolean = True
     Public server_URL As String

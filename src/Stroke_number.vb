@@ -83,7 +83,7 @@ Public Class Stroke_Number : Inherits Stroke
         drawingContext.DrawText(numberText, textPos)
     End Sub
 
-    Private Sub Stroke_Check_StylusPointsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.StylusPointsChanged
+    Private Sub Stroke_Number_StylusPointsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.StylusPointsChanged
         Call DrawEllipData()
     End Sub
 

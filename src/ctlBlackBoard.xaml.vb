@@ -16,16 +16,16 @@ Public Class ctlBlackBoard
   Private _ScreenInk() As DataParsing
 
   ''' <summary>
-  ''' With x True the screen ink and the selected board's ink are swapped; with x False the board
-  ''' is only shown or hidden. The style picker and the page bar follow the board.
+  ''' With swapInk True the screen ink and the selected board's ink are swapped; with swapInk
+  ''' False the board is only shown or hidden. The style picker and the page bar follow the board.
   ''' </summary>
-  Public Property IsShow(x As Boolean) As Boolean
+  Public Property IsShow(swapInk As Boolean) As Boolean
     Get
       Return _IsShow
     End Get
     Set(value As Boolean)
       _IsShow = value
-      If x Then
+      If swapInk Then
         If value Then
           _ScreenInk = PageWorker.StrokeToData(_DrawForm.inkCanvas1.Strokes)
           LoadInk(_Ink(_Selected - 1))

@@ -51,16 +51,16 @@ Public Class ctlBlackBoard_Style
 
   End Sub
 
-  Private Sub ctlBlackBoard_Setup_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+  Private Sub ctlBlackBoard_Style_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
   End Sub
 
-  Private Sub ctlBlackBoard_Setup_LostFocus(sender As Object, e As RoutedEventArgs) Handles Me.LostFocus
+  Private Sub ctlBlackBoard_Style_LostFocus(sender As Object, e As RoutedEventArgs) Handles Me.LostFocus
     ' The IsShow setter always starts an animation, so the check avoids replaying the close.
     If IsShow Then IsShow = False
   End Sub
 
-  Private Sub ctlBlackBoard_Setup_IsVisibleChanged(sender As Object, e As Windows.DependencyPropertyChangedEventArgs) Handles Me.IsVisibleChanged
+  Private Sub ctlBlackBoard_Style_IsVisibleChanged(sender As Object, e As Windows.DependencyPropertyChangedEventArgs) Handles Me.IsVisibleChanged
     If Me.Visibility <> Windows.Visibility.Visible Then
       If IsShow Then IsShow = False
     End If
@@ -124,24 +124,24 @@ Public Class ctlBlackBoard_Style
 
 
   Private Sub ShowAni(runSec As Double, doShow As Boolean)
-    Dim RotationAnimation As New System.Windows.Media.Animation.DoubleAnimation
-    RotationAnimation.AccelerationRatio = 0
-    RotationAnimation.DecelerationRatio = 0.3
-    RotationAnimation.Duration = New Duration(TimeSpan.FromSeconds(runSec))
+    Dim widthAnimation As New System.Windows.Media.Animation.DoubleAnimation
+    widthAnimation.AccelerationRatio = 0
+    widthAnimation.DecelerationRatio = 0.3
+    widthAnimation.Duration = New Duration(TimeSpan.FromSeconds(runSec))
     ' HoldEnd keeps the animated width after the run ends. The local Width value underneath stays
     ' 0.
-    RotationAnimation.FillBehavior = System.Windows.Media.Animation.FillBehavior.HoldEnd
+    widthAnimation.FillBehavior = System.Windows.Media.Animation.FillBehavior.HoldEnd
     If doShow Then
-      RotationAnimation.From = 0
-      RotationAnimation.To = iconAreaWith
+      widthAnimation.From = 0
+      widthAnimation.To = iconAreaWith
     Else
-      RotationAnimation.From = iconAreaWith
-      RotationAnimation.To = 0
+      widthAnimation.From = iconAreaWith
+      widthAnimation.To = 0
     End If
-    AddHandler RotationAnimation.Completed, AddressOf Ani_Completed
+    AddHandler widthAnimation.Completed, AddressOf Ani_Completed
     ' Starting a new animation on Width replaces any running one, so toggling mid-slide restarts
     ' from the full From value.
-    iconArea.BeginAnimation(Grid.WidthProperty, RotationAnimation)
+    iconArea.BeginAnimation(Grid.WidthProperty, widthAnimation)
   End Sub
 
   Private Sub Ani_Completed(sender As Object, e As EventArgs)

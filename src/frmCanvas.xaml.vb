@@ -1307,7 +1307,7 @@ Public Class frmCanvas
                 drawingCon.DrawLine(New Pen(brush, 2), New Point(0, w / 2), New Point(w, w / 2))
                 drawingCon.DrawLine(New Pen(brush, 2), New Point(w / 2, 0), New Point(w / 2, w))
                 drawingCon.Close()
-                GoTo Label01
+                GoTo RenderCursor
             End If
 
             If IsTextInputMode Then
@@ -1318,24 +1318,24 @@ Public Class frmCanvas
                 ' The caret line runs from the centre downward in the lower half of the square.
                 drawingCon.DrawLine(New Pen(brush, 3), New Point(w / 2, w / 2), New Point(w / 2, w))
                 drawingCon.Close()
-                GoTo Label01
+                GoTo RenderCursor
             End If
 
             If IsMovingMode Then
                 w = DrawDefaultCursor(drawingCon, True)
                 drawingCon.Close()
-                GoTo Label01
+                GoTo RenderCursor
             End If
 
             If IsCheckIconMode Then
                 ' The icon branches skip the explicit Close. Leaving the Using block disposes the
                 ' drawing context, which closes it before rendering.
                 w = DrawCheckIconCursor(drawingCon, brush)
-                GoTo Label01
+                GoTo RenderCursor
 
             ElseIf IsNumIconMode Then
                 w = DrawNumIconCursor(drawingCon, brush)
-                GoTo Label01
+                GoTo RenderCursor
             End If
 
             Dim circleWidth As Double = 0
@@ -1373,7 +1373,7 @@ Public Class frmCanvas
                 w = circleWidth
             End If
         End Using
-Label01:
+RenderCursor:
         ' w is both width and height. The cursor bitmap is always square, at 96 dpi.
         Dim pngRender As New RenderTargetBitmap(w, w, 96, 96, PixelFormats.Pbgra32)
         pngRender.Render(visual)
@@ -2405,13 +2405,13 @@ Label01:
                 touchPosGab = Math.Sqrt((pt01.X - pt02.X) ^ 2 + (pt01.Y - pt02.Y) ^ 2)
 
                 ' 紀錄第 1 個 touch pos 位置
-                If isTouchMove AndAlso touchPosGab > isTouchDistance Then
+                If isTouchMove AndAlso touchPosGab > touchGestureDistance Then
                     ' The pan reference is set only when the two fingers are farther apart than
-                    ' isTouchDistance.
+                    ' touchGestureDistance.
                     firstTouchPos = pt02
                 End If
 
-                If isTouchZoom AndAlso touchPosGab > isTouchDistance Then
+                If isTouchZoom AndAlso touchPosGab > touchGestureDistance Then
                     ' A second finger arriving within 500 ms of the previous second-finger arrival
                     ' resets the zoom to 100%.
                     If Math.Abs(Math.Abs(Environment.TickCount) - Math.Abs(touchTick)) < 500 Then
@@ -2432,7 +2432,7 @@ Label01:
     End Sub
 
     Private Sub mainGrid_PreviewTouchMove(sender As Object, e As System.Windows.Input.TouchEventArgs) Handles mainGrd.PreviewTouchMove
-        Dim mid As Double
+        Dim fingerDistance As Double
         Dim pt01 As Point
         Dim pt02 As Point
 
@@ -2442,21 +2442,21 @@ Label01:
                 pt01 = touch01.GetTouchPoint(frmGrid).Position
                 pt02 = touch02.GetTouchPoint(frmGrid).Position
 
-                mid = Math.Sqrt((pt01.X - pt02.X) ^ 2 + (pt01.Y - pt02.Y) ^ 2)
-                ' Zoom starts once the finger distance changes by more than isTouchDistance. The
-                ' dead zone is subtracted, and the reference follows the fingers. Example: with
+                fingerDistance = Math.Sqrt((pt01.X - pt02.X) ^ 2 + (pt01.Y - pt02.Y) ^ 2)
+                ' Zoom starts once the finger distance changes by more than touchGestureDistance.
+                ' The dead zone is subtracted, and the reference follows the fingers. Example: with
                 ' dead zone 20, reference 300 and fingers 360 apart, 40/200 adds 0.2 and the
                 ' reference becomes 340.
-                If isTouchZoom AndAlso Math.Abs(mid - touchPosGab) > isTouchDistance Then
+                If isTouchZoom AndAlso Math.Abs(fingerDistance - touchPosGab) > touchGestureDistance Then
                     Dim scaleG As Double
 
-                    scaleG = mid - touchPosGab
+                    scaleG = fingerDistance - touchPosGab
                     If scaleG < 0 Then
-                        scaleG += isTouchDistance
-                        touchPosGab = mid + isTouchDistance
+                        scaleG += touchGestureDistance
+                        touchPosGab = fingerDistance + touchGestureDistance
                     Else
-                        scaleG -= isTouchDistance
-                        touchPosGab = mid - isTouchDistance
+                        scaleG -= touchGestureDistance
+                        touchPosGab = fingerDistance - touchGestureDistance
                     End If
 
                     ' 200 pixels of change in finger distance equals 1.0 of magnification.
@@ -2474,7 +2474,7 @@ Label01:
                 End If
 
                 ' Panning follows the second finger, with the same edge limits as mouse panning.
-                If isTouchMove AndAlso touchPosGab > isTouchDistance Then
+                If isTouchMove AndAlso touchPosGab > touchGestureDistance Then
                     Dim gridMargin As Thickness
 
                     gridMargin = mainGrd.Margin

@@ -90,18 +90,18 @@ Public Class frm_Capture_Select
             Dim pStart As Point = m_Pos
             Dim pEnd As Point = e.GetPosition(Me.mainGrd)
 
-            Dim pCurrent As Point = pEnd - m_Pos
+            Dim dragOffset As Point = pEnd - m_Pos
 
-            If pCurrent.X < 0 Then
+            If dragOffset.X < 0 Then
                 pStart.X = pEnd.X
             End If
-            If pCurrent.Y < 0 Then
+            If dragOffset.Y < 0 Then
                 pStart.Y = pEnd.Y
             End If
 
             Me.selRect.Margin = New Thickness(pStart.X, pStart.Y, 0, 0)
-            Me.selRect.Width = Math.Abs(pCurrent.X)
-            Me.selRect.Height = Math.Abs(pCurrent.Y)
+            Me.selRect.Width = Math.Abs(dragOffset.X)
+            Me.selRect.Height = Math.Abs(dragOffset.Y)
 
             Me.cutRect.Rect = New Rect(Me.selRect.Margin.Left, Me.selRect.Margin.Top, Me.selRect.Width, Me.selRect.Height)
         End If

@@ -423,7 +423,7 @@ Public Class frm_Shotkey
         isTouchZoom = chkIsZoom.IsChecked
 
         ' CInt rounds the slider's double, so 123.6 is stored as 124.
-        isTouchDistance = CInt(touchDistance.Value)
+        touchGestureDistance = CInt(touchDistance.Value)
 
         labDistance.Content = CStr(CInt(touchDistance.Value))
         WriteRegKey("CU", "Software\ICanZoomit", "touchDistance", CStr(CInt(touchDistance.Value)), True)
