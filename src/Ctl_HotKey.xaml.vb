@@ -71,7 +71,7 @@ Public Class Ctl_HotKey
     End Set
   End Property
 
-  Private Sub labKey_GotFocus(sender As Object, e As System.Windows.RoutedEventArgs) Handles txtKey.GotFocus
+  Private Sub txtKey_GotFocus(sender As Object, e As System.Windows.RoutedEventArgs) Handles txtKey.GotFocus
     txtKey.Background = System.Windows.Media.Brushes.Red
     txtKey.Foreground = System.Windows.Media.Brushes.White
     txtKey.FontWeight = System.Windows.FontWeights.Bold
@@ -83,7 +83,7 @@ Public Class Ctl_HotKey
 
   End Sub
 
-  Private Sub labKey_LostFocus(sender As Object, e As System.Windows.RoutedEventArgs) Handles txtKey.LostFocus
+  Private Sub txtKey_LostFocus(sender As Object, e As System.Windows.RoutedEventArgs) Handles txtKey.LostFocus
     txtKey.Background = System.Windows.Media.Brushes.White
     txtKey.Foreground = System.Windows.Media.Brushes.Black
     txtKey.FontWeight = System.Windows.FontWeights.Normal
@@ -91,7 +91,7 @@ Public Class Ctl_HotKey
 
   End Sub
 
-  Private Sub labKey_PreviewKeyUp(sender As Object, e As KeyEventArgs) Handles txtKey.PreviewKeyUp
+  Private Sub txtKey_PreviewKeyUp(sender As Object, e As KeyEventArgs) Handles txtKey.PreviewKeyUp
     Dim keyString As String = UCase(e.Key.ToString)
     ' A key consumed by the IME reports its real key here instead of e.Key.
     If e.ImeProcessedKey Then keyString = UCase(e.ImeProcessedKey.ToString)

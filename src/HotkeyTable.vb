@@ -51,13 +51,13 @@ Module HotkeyTable
         Return CInt(isCtrl) & "_" & CInt(isShift) & "_" & CInt(isAlt) & "_" & shotKey
     End Function
 
-    Public Function getHotkey(key As String, ByRef isCtrl As Boolean, ByRef isShift As Boolean, ByRef isAlt As Boolean, ByRef shotKey As String, ByRef hexStr As String) As Boolean
-        hexStr = _HashArry(key)
+    Public Function getHotkey(key As String, ByRef isCtrl As Boolean, ByRef isShift As Boolean, ByRef isAlt As Boolean, ByRef shotKey As String, ByRef functionId As String) As Boolean
+        functionId = _HashArry(key)
         Return DecodeKey(key, isCtrl, isShift, isAlt, shotKey)
     End Function
 
-    Public Function getDisableHotkey(key As String, ByRef isCtrl As Boolean, ByRef isShift As Boolean, ByRef isAlt As Boolean, ByRef shotKey As String, ByRef hexStr As String) As Boolean
-        hexStr = _DisAbleArry(key)
+    Public Function getDisableHotkey(key As String, ByRef isCtrl As Boolean, ByRef isShift As Boolean, ByRef isAlt As Boolean, ByRef shotKey As String, ByRef functionId As String) As Boolean
+        functionId = _DisAbleArry(key)
         Return DecodeKey(key, isCtrl, isShift, isAlt, shotKey)
     End Function
 

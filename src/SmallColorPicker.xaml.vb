@@ -206,8 +206,8 @@ Public Class SmallColorPicker
         Next
     End Sub
 
-    Private Sub AddColor(ByVal can As Color)
-        Picker.Items.Add(can)
+    Private Sub AddColor(ByVal swatch As Color)
+        Picker.Items.Add(swatch)
     End Sub
 
 End Class

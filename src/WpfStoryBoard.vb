@@ -52,7 +52,7 @@ Module WpfStoryBoard
     Private DoubleCallback As Action(Of FrameworkElement, Double)
     Private DoubleObj As FrameworkElement
     Private DoubleEndValue As Double
-    Public Sub DoubleAnimation(target As FrameworkElement, sValue As Double, eValue As Double, ActionType As DependencyProperty, runSec As Double,
+    Public Sub DoubleAnimation(target As FrameworkElement, sValue As Double, eValue As Double, targetProperty As DependencyProperty, runSec As Double,
                                    callback As Action(Of FrameworkElement, Double))
         Dim dblAnimation As DoubleAnimation = New DoubleAnimation()
         dblAnimation.From = sValue
@@ -67,7 +67,7 @@ Module WpfStoryBoard
         DoubleObj = target
         DoubleEndValue = eValue
         DoubleCallback = callback
-        target.BeginAnimation(ActionType, dblAnimation)
+        target.BeginAnimation(targetProperty, dblAnimation)
     End Sub
     Private Sub DoubleAnimation_Completed(sender As Object, e As System.EventArgs)
         If (DoubleCallback <> Nothing) Then
@@ -86,23 +86,23 @@ Module WpfStoryBoard
     Private StoryBoardCallback As Action(Of String, Thickness)
     Public Sub StoryBoard_BackEase(targetCtlName As String, sValue As Thickness, eValue As Thickness, runSec As Double, ele As FrameworkElement,
                                    callback As Action(Of String, Thickness), Optional Amp As Double = 1, Optional sOpacity As Double = 0, Optional eOpacity As Double = 0)
-        Dim threanimation As ThicknessAnimation = New ThicknessAnimation()
-        Dim threbackEase As BackEase = New BackEase()
-        threanimation.From = sValue
-        threanimation.To = eValue
-        threanimation.Duration = New Duration(TimeSpan.FromSeconds(runSec))
-        threanimation.FillBehavior = FillBehavior.Stop
+        Dim marginAnimation As ThicknessAnimation = New ThicknessAnimation()
+        Dim easing As BackEase = New BackEase()
+        marginAnimation.From = sValue
+        marginAnimation.To = eValue
+        marginAnimation.Duration = New Duration(TimeSpan.FromSeconds(runSec))
+        marginAnimation.FillBehavior = FillBehavior.Stop
         ' BackEase in EaseInOut pulls back before leaving and overshoots before settling; Amp sets
         ' how far.
-        threbackEase.EasingMode = EasingMode.EaseInOut
-        threbackEase.Amplitude = Amp
-        threanimation.EasingFunction = threbackEase
+        easing.EasingMode = EasingMode.EaseInOut
+        easing.Amplitude = Amp
+        marginAnimation.EasingFunction = easing
         ' The target name is resolved in the namescope of the ele passed to Begin.
-        Storyboard.SetTargetName(threanimation, targetCtlName)
-        Storyboard.SetTargetProperty(threanimation, New PropertyPath(FrameworkElement.MarginProperty))
+        Storyboard.SetTargetName(marginAnimation, targetCtlName)
+        Storyboard.SetTargetProperty(marginAnimation, New PropertyPath(FrameworkElement.MarginProperty))
         Dim sboard As Storyboard = New Storyboard
         AddHandler sboard.Completed, AddressOf StoryBoard_BackEase_Complete
-        sboard.Children.Add(threanimation)
+        sboard.Children.Add(marginAnimation)
 
         ' Opacity joins the storyboard only when the two values differ; the 0,0 defaults leave it
         ' out.

@@ -446,14 +446,14 @@ Partial Public Class frmTimer
 
             ' 타이머 라벨 깜빡깜빡
             Task.Factory.StartNew(Sub()
-                                      Dim debug As Integer = 0
+                                      Dim blinkTicks As Integer = 0
 
                                       ' The loop runs every 100 ms and toggles the opacity on
                                       ' every tenth pass, which blinks about once a second.
                                       Do While (_IsPause)
-                                          debug += 1
+                                          blinkTicks += 1
 
-                                          If (debug Mod 10 = 0) Then
+                                          If (blinkTicks Mod 10 = 0) Then
                                               Application.Current.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(
                                                                                     Sub()
                                                                                         Try
@@ -466,7 +466,7 @@ Partial Public Class frmTimer
 
                                                                                         End Try
 
-                                                                                        debug = 0
+                                                                                        blinkTicks = 0
                                                                                     End Sub))
                                           End If
                                           System.Threading.Thread.Sleep(100)

@@ -11,7 +11,7 @@ Public Class frmZoomit_Win11
         Public width As Double
         Public height As Double
     End Structure
-    Private LastCurHwnd As IntPtr
+    Private LastCursorHandle As IntPtr
 
     <Runtime.InteropServices.DllImport("kernel32.dll", ExactSpelling:=True, CharSet:=Runtime.InteropServices.CharSet.Auto)>
     Private Shared Function GetLastError() As Integer
@@ -117,7 +117,7 @@ Public Class frmZoomit_Win11
 
         ' If the handle is the same as last frame, the cached entry is reused and only the margin
         ' below changes.
-        If LastCurHwnd = curInfo.hCursor Then
+        If LastCursorHandle = curInfo.hCursor Then
             MouserIcon_Info = CurTable.Item(curInfo.hCursor)
         Else
             ' The cache is keyed by cursor handle, so each handle's image is built only once.
@@ -140,7 +140,7 @@ Public Class frmZoomit_Win11
             Me.mouserCursor.Width = MouserIcon_Info.width
             Me.mouserCursor.Height = MouserIcon_Info.height
             Me.mouserCursor.Source = MouserIcon_Info.curImage
-            LastCurHwnd = curInfo.hCursor
+            LastCursorHandle = curInfo.hCursor
         End If
 
         'CrossDPI Self Detect Margin Method
@@ -150,17 +150,17 @@ Public Class frmZoomit_Win11
 
     Private Function CaptureCursor(ByRef curInfo As CURSORINFO, ByRef position As POINT) As System.Windows.Media.Imaging.BitmapImage
 
-        Dim pics As IntPtr
+        Dim hCursorCopy As IntPtr
         Dim icInfo As New ICONINFO
         Dim retImageSource As System.Windows.Media.Imaging.BitmapImage
-        pics = CopyIcon(curInfo.hCursor)
+        hCursorCopy = CopyIcon(curInfo.hCursor)
 
-        If pics = IntPtr.Zero Then
+        If hCursorCopy = IntPtr.Zero Then
             Return Nothing
         End If
 
-        If Not (GetIconInfo(pics, icInfo)) Then
-            DestroyIcon(pics)
+        If Not (GetIconInfo(hCursorCopy, icInfo)) Then
+            DestroyIcon(hCursorCopy)
             Return Nothing
         End If
         ' These are written back through ByRef into the cache entry's hotSpot.
@@ -206,14 +206,14 @@ Public Class frmZoomit_Win11
                 resultBitmap.Dispose()
             Else
                 ' Colour cursors are converted through Icon, which keeps their own alpha.
-                Dim retBitmap As System.Drawing.Bitmap = System.Drawing.Icon.FromHandle(pics).ToBitmap
+                Dim retBitmap As System.Drawing.Bitmap = System.Drawing.Icon.FromHandle(hCursorCopy).ToBitmap
                 retImageSource = BitmapToBitmpaImage(retBitmap)
                 retBitmap.Dispose()
             End If
 
             ' The copied icon and the bitmaps GetIconInfo made are the caller's to free; hbmColor
             ' is zero for a monochrome cursor.
-            DestroyIcon(pics)
+            DestroyIcon(hCursorCopy)
             DeleteObject(icInfo.hbmMask)
             DeleteObject(icInfo.hbmColor)
 

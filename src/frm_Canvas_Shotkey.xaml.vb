@@ -3,7 +3,7 @@ Imports System.Windows
 Imports System.Windows.Media
 
 Public Class frm_Canvas_Shotkey
-    Dim NextTopPosX As Int32 = 0
+    Dim NextTopPosY As Int32 = 0
 
     Dim HashArry As Hashtable
     Dim HashTitle As Hashtable
@@ -15,17 +15,17 @@ Public Class frm_Canvas_Shotkey
             HashTitle = _HashTitle.Clone
             DisAbleArry = _DisAbleArry.Clone
 
-            Dim IsCtrl, IsShift, IsAlt As Boolean, ShotKey, HexStr As String
+            Dim IsCtrl, IsShift, IsAlt As Boolean, ShotKey, functionId As String
 
             '===============================================================================================
             For i As Int32 = 0 To _HotkeyIndex.Count - 1
                 For Each item As DictionaryEntry In HashArry
                     If _HotkeyIndex(i).ToString() = item.Value.ToString Then
-                        If getHotkey(item.Key.ToString(), IsCtrl, IsShift, IsAlt, ShotKey, HexStr) = False Then
+                        If getHotkey(item.Key.ToString(), IsCtrl, IsShift, IsAlt, ShotKey, functionId) = False Then
                             Exit For
                         End If
                         Dim TitleHelp() As String = HashTitle.Item(item.Value).ToString.Split("#")
-                        Me.InsertControl(TitleHelp(0), IsCtrl, IsShift, IsAlt, ShotKey, TitleHelp(1), HexStr)
+                        Me.InsertControl(TitleHelp(0), IsCtrl, IsShift, IsAlt, ShotKey, TitleHelp(1), functionId)
                         Exit For
                     End If
                 Next
@@ -34,14 +34,14 @@ Public Class frm_Canvas_Shotkey
             For i As Int32 = 0 To _DisAbleArry.Count - 1
                 For Each item As DictionaryEntry In DisAbleArry
                     If _DisAbleIndex(i).ToString() = item.Value.ToString Then
-                        If getDisableHotkey(item.Key.ToString(), IsCtrl, IsShift, IsAlt, ShotKey, HexStr) = False Then
+                        If getDisableHotkey(item.Key.ToString(), IsCtrl, IsShift, IsAlt, ShotKey, functionId) = False Then
                             Exit For
                         End If
                         Dim TitleHelp() As String = HashTitle.Item(item.Value).ToString.Split("#")
                         If TitleHelp(0) = "-" Then
                             Exit For
                         End If
-                        Me.InsertControl(TitleHelp(0), IsCtrl, IsShift, IsAlt, ShotKey, TitleHelp(1), HexStr, True)
+                        Me.InsertControl(TitleHelp(0), IsCtrl, IsShift, IsAlt, ShotKey, TitleHelp(1), functionId, True)
                         Exit For
                     End If
                 Next
@@ -60,13 +60,13 @@ Public Class frm_Canvas_Shotkey
         End If
 
         userCtl.VerticalAlignment = VerticalAlignment.Top
-        userCtl.Margin = New Thickness(0, Me.NextTopPosX, 0, 0)
+        userCtl.Margin = New Thickness(0, Me.NextTopPosY, 0, 0)
         userCtl.SetHotkeyData(Title, isCtrl, isShift, isAlt, charStr, helpStr, OrgKeyValue, IsReadOnly)
         AddHandler userCtl.ChangeHotkey, AddressOf HotkeyChange
 
         grdList.Children.Add(userCtl)
 
-        Me.NextTopPosX += 35
+        Me.NextTopPosY += 35
     End Sub
 
     Private Sub HotkeyChange(sender As Object, isCtrl As Boolean, isShift As Boolean, isAlt As Boolean, charStr As String, OrgKeyValue As String)

@@ -114,7 +114,7 @@ Partial Public Class frmZoom
     End Function
 
     <System.Runtime.InteropServices.DllImport("Magnification.dll", EntryPoint:="MagShowSystemCursor")> _
-    Private Shared Function MagShowSystemCursor(ByVal a As Boolean) As Boolean
+    Private Shared Function MagShowSystemCursor(ByVal fShowCursor As Boolean) As Boolean
     End Function
 
     <System.Runtime.InteropServices.DllImport("kernel32.dll", CharSet:=System.Runtime.InteropServices.CharSet.Unicode)> _
@@ -317,7 +317,7 @@ Partial Public Class frmZoom
         End Get
         Set(ByVal value As Single)
             Try
-                Dim ptr As IntPtr
+                Dim oldHwndMag As IntPtr
                 ' The value is clamped to [MinMagify, MaxMagify]; e.g. reduce() from 1.1 gives
                 ' 0.9, stored as exactly 1.0, which is the value UpdateMaginifier tests to show
                 ' the whole screen.
@@ -339,7 +339,7 @@ Partial Public Class frmZoom
                     ' one is destroyed, so a window exists throughout. Before BeginMagify creates
                     ' the first window, only the value and the sizes are stored.
                     If Not (hwndMag = IntPtr.Zero) Then
-                        ptr = hwndMag
+                        oldHwndMag = hwndMag
                         hwndMag = SetupMagnifier()
                         ' The InvertColor setter writes to hwndMag, which is now the new window,
                         ' so this re-applies the current colour style to it.
@@ -354,7 +354,7 @@ Partial Public Class frmZoom
                         captureRect = UpdateMaginifier()
                         MagSetWindowSource(hwndMag, captureRect)
 
-                        DestroyWindow(ptr)
+                        DestroyWindow(oldHwndMag)
 
                     End If
                     IsZoomPause = wasPaused

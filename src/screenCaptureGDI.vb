@@ -48,30 +48,30 @@ Public Class screenCaptureGDI
     ''' are rounded.
     ''' </summary>
     Public Function Capture(ByVal captureArea As Rect) As BitmapSource
-        Dim desktopWindowHandle As IntPtr = GetDC(GetDesktopWindow())
-        Dim dc As IntPtr = CreateCompatibleDC(desktopWindowHandle)
-        Dim bmp As IntPtr = CreateCompatibleBitmap(desktopWindowHandle, captureArea.Width, captureArea.Height)
+        Dim desktopDC As IntPtr = GetDC(GetDesktopWindow())
+        Dim dc As IntPtr = CreateCompatibleDC(desktopDC)
+        Dim bmp As IntPtr = CreateCompatibleBitmap(desktopDC, captureArea.Width, captureArea.Height)
 
         ' The bitmap must be selected into the memory DC before BitBlt, or the copy has no target.
         Dim oldBmp As IntPtr = SelectObject(dc, bmp)
-        BitBlt(dc, 0, 0, captureArea.Width, captureArea.Height, desktopWindowHandle, captureArea.X, captureArea.Y, SRCCOPY)
+        BitBlt(dc, 0, 0, captureArea.Width, captureArea.Height, desktopDC, captureArea.X, captureArea.Y, SRCCOPY)
         ' A bitmap still selected into a DC cannot be deleted, so the DC gets its own one back.
         SelectObject(dc, oldBmp)
         ' This copies the pixels into a new image, so the GDI bitmap can be deleted right after.
         Dim ImgSource As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(bmp, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
         DeleteObject(bmp)
-        ReleaseDC(IntPtr.Zero, desktopWindowHandle)
+        ReleaseDC(IntPtr.Zero, desktopDC)
         DeleteDC(dc)
         Return ImgSource
     End Function
 
     Public Function CaptureBMP(ByVal captureArea As Rect) As Drawing.Bitmap
-        Dim desktopWindowHandle As IntPtr = GetDC(GetDesktopWindow())
-        Dim dc As IntPtr = CreateCompatibleDC(desktopWindowHandle)
-        Dim bmp As IntPtr = CreateCompatibleBitmap(desktopWindowHandle, captureArea.Width, captureArea.Height)
+        Dim desktopDC As IntPtr = GetDC(GetDesktopWindow())
+        Dim dc As IntPtr = CreateCompatibleDC(desktopDC)
+        Dim bmp As IntPtr = CreateCompatibleBitmap(desktopDC, captureArea.Width, captureArea.Height)
 
         Dim oldBmp As IntPtr = SelectObject(dc, bmp)
-        BitBlt(dc, 0, 0, captureArea.Width, captureArea.Height, desktopWindowHandle, captureArea.X, captureArea.Y, SRCCOPY)
+        BitBlt(dc, 0, 0, captureArea.Width, captureArea.Height, desktopDC, captureArea.X, captureArea.Y, SRCCOPY)
         ' A bitmap still selected into a DC cannot be deleted, so the DC gets its own one back.
         SelectObject(dc, oldBmp)
 
@@ -79,7 +79,7 @@ Public Class screenCaptureGDI
         Dim bmpA As Drawing.Bitmap = Drawing.Bitmap.FromHbitmap(bmp)
 
         DeleteObject(bmp)
-        ReleaseDC(IntPtr.Zero, desktopWindowHandle)
+        ReleaseDC(IntPtr.Zero, desktopDC)
         DeleteDC(dc)
 
         Return bmpA

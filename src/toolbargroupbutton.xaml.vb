@@ -224,19 +224,19 @@ Public Class toolbarGroupButton
     End Sub
 
     Public Sub WidthAnimation(ByRef target As FrameworkElement, ByVal sValue As Double, ByVal eValue As Double, ByVal runSec As Double, Optional ByVal callback As Action = Nothing, Optional ByVal FillBehaviorStatus As FillBehavior = FillBehavior.Stop)
-        Dim button_MouseLeftButtonDown_WidthExtend As New DoubleAnimation()
-        button_MouseLeftButtonDown_WidthExtend.From = sValue
-        button_MouseLeftButtonDown_WidthExtend.To = eValue
+        Dim resizeAnimation As New DoubleAnimation()
+        resizeAnimation.From = sValue
+        resizeAnimation.To = eValue
         ' The two ratios sum to 1.0, the most allowed. The motion speeds up briefly and eases out
         ' over the last 90%.
-        button_MouseLeftButtonDown_WidthExtend.AccelerationRatio = 0.1
-        button_MouseLeftButtonDown_WidthExtend.DecelerationRatio = 0.9
-        button_MouseLeftButtonDown_WidthExtend.Duration = New Duration(TimeSpan.FromSeconds(runSec))
-        button_MouseLeftButtonDown_WidthExtend.FillBehavior = FillBehaviorStatus
-        AddHandler button_MouseLeftButtonDown_WidthExtend.Completed, AddressOf Animation_Completed
+        resizeAnimation.AccelerationRatio = 0.1
+        resizeAnimation.DecelerationRatio = 0.9
+        resizeAnimation.Duration = New Duration(TimeSpan.FromSeconds(runSec))
+        resizeAnimation.FillBehavior = FillBehaviorStatus
+        AddHandler resizeAnimation.Completed, AddressOf Animation_Completed
         ' Replaces any Width animation still running on the target, so a quick enter/leave
         ' reverses from the current width.
-        target.BeginAnimation(FrameworkElement.WidthProperty, button_MouseLeftButtonDown_WidthExtend)
+        target.BeginAnimation(FrameworkElement.WidthProperty, resizeAnimation)
     End Sub
 
     Private Sub Animation_Completed(ByVal sender As Object, ByVal e As System.EventArgs)
